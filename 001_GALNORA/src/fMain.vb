@@ -696,7 +696,7 @@ Public Class fMain
         Try
             If cmbDeviceRENREVO.SelectedItem Is Nothing Then
                 result = "Selezionare un dispositivo!"
-            ElseIf dev Is Nothing Then
+            ElseIf val < 0 Then
                 result = "Selezionare un comando!"
             Else
                 If connetti() Then

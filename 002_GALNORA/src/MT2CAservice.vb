@@ -68,13 +68,13 @@ Public Class MT2CAservice
             server.Log("MT2CAservice.OnPause |" & ControlChars.NewLine _
                        & " Il servizio viene sospeso", TraceEventType.Information)
             ' The state is read before either pause call so that OnContinue reopens exactly the
-            ' channels that were open. accettaRENREVO covers both TCP and UDP, accettaCAN covers TCP
-            ' only, and accettaUDP covers UDP only.
+            ' channels that were open. Accetta covers both TCP and UDP, AccettaTCP covers TCP
+            ' only, and AccettaUDP covers UDP only.
             beforePause = server.serverRENREVO.stato
-            If beforePause = RENREVO.StatoServer.accettaRENREVO OrElse beforePause = RENREVO.StatoServer.accettaCAN Then
+            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.AccettaTCP Then
                 server.serverRENREVO.PausaAccetta()
             End If
-            If beforePause = RENREVO.StatoServer.accettaRENREVO OrElse beforePause = RENREVO.StatoServer.accettaUDP Then
+            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.accettaUDP Then
                 server.serverRENREVO.PausaAccettaUDP()
             End If
             MyBase.OnPause()
@@ -95,10 +95,10 @@ Public Class MT2CAservice
 
             ' This mirrors OnPause. If the service was paused in any other state, nothing is
             ' reopened.
-            If beforePause = RENREVO.StatoServer.accettaRENREVO OrElse beforePause = RENREVO.StatoServer.accettaCAN Then
+            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.AccettaTCP Then
                 server.serverRENREVO.AccettaConnessioni()
             End If
-            If beforePause = RENREVO.StatoServer.accettaRENREVO OrElse beforePause = RENREVO.StatoServer.accettaUDP Then
+            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.accettaUDP Then
                 server.serverRENREVO.AccettaUDP()
             End If
             MyBase.OnContinue()
@@ -291,27 +291,27 @@ Class MT2CAserver
             Case 140
                 ' Accepting is reopened only when the server is running and TCP is not already
                 ' being accepted.
-                If serverRENREVO.stato <> RENREVO.StatoServer.accettaRENREVO AndAlso serverRENREVO.stato <> RENREVO.StatoServer.accettaCAN AndAlso serverRENREVO.stato <> 0 Then
+                If serverRENREVO.stato <> RENREVO.StatoServer.Accetta AndAlso serverRENREVO.stato <> RENREVO.StatoServer.AccettaTCP AndAlso serverRENREVO.stato <> 0 Then
                     serverRENREVO.AccettaConnessioni()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Ricezione delle connessioni TCP abilitata", TraceEventType.Information)
                 End If
             Case 141
-                If serverRENREVO.stato = RENREVO.StatoServer.accettaRENREVO OrElse serverRENREVO.stato = RENREVO.StatoServer.accettaCAN Then
+                If serverRENREVO.stato = RENREVO.StatoServer.Accetta OrElse serverRENREVO.stato = RENREVO.StatoServer.AccettaTCP Then
                     serverRENREVO.PausaAccetta()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Ricezione delle connessioni TCP disabilitata", TraceEventType.Information)
                 End If
 
             Case 150
-                If serverRENREVO.stato <> RENREVO.StatoServer.accettaRENREVO AndAlso serverRENREVO.stato <> RENREVO.StatoServer.accettaUDP AndAlso serverRENREVO.stato <> 0 Then
+                If serverRENREVO.stato <> RENREVO.StatoServer.Accetta AndAlso serverRENREVO.stato <> RENREVO.StatoServer.accettaUDP AndAlso serverRENREVO.stato <> 0 Then
                     serverRENREVO.AccettaUDP()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Ricezione delle connessioni UDP abilitata", TraceEventType.Information)
                 End If
 
             Case 151
-                If serverRENREVO.stato = RENREVO.StatoServer.accettaRENREVO OrElse serverRENREVO.stato = RENREVO.StatoServer.accettaUDP Then
+                If serverRENREVO.stato = RENREVO.StatoServer.Accetta OrElse serverRENREVO.stato = RENREVO.StatoServer.accettaUDP Then
                     serverRENREVO.PausaAccettaUDP()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Ricezione delle connessioni UDP disabilitata", TraceEventType.Information)

@@ -71,7 +71,7 @@ Partial Public Class RenrevoServerMT
             For Each d As KeyValuePair(Of Integer, RenrevoDevice) In c.Dispositivi
                 If Not d.Value.connection Is Nothing AndAlso d.Value.connection.Connected Then
                     d.Value.newconn = False
-                    d.Value.Connetti()
+                    d.Value.Connetti(False)
                 End If
             Next
         Next
@@ -238,6 +238,9 @@ Partial Public Class RenrevoServerMT
 
 
     Public Function Presenti(ByVal CodiceContenitore As String) As Integer
+        For Each c As Contenitore In Contenitori
+            If c.Codice = CodiceContenitore Then Return c.Entrati - c.Usciti
+        Next
         Return 0
     End Function
 #Region " SERVER TCP MID@TICK "
@@ -363,7 +366,7 @@ Partial Public Class RenrevoServerMT
                 Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Stato connessioni server: " & result(0), TraceEventType.Information)
             Case "WS"
                 If dati(1) = "0" Then
-                    ll = serverMT.controlla(dati(2), 0, dati(3), 0)
+                    ll = serverMT.controlla(dati(2), 0, dati(3), 0, False)
                 Else
                     ll = serverMT.controlla(dati(2), 0, dati(3), 0, True)
                 End If
@@ -668,7 +671,7 @@ Partial Public Class RenrevoServerMT
                     d.InviaComandoRENREVO(mex_out)
                 End If
                 If Not d.connection Is Nothing AndAlso d.connection.Connected Then
-                    d.Connetti()
+                    d.Connetti(False)
                 End If
                 numConnessioni -= 1
             End SyncLock
@@ -756,6 +759,7 @@ Partial Public Class RenrevoServerMT
             ElseIf Me.stato = StatoServer.Accetta Then
                 Me.stato = StatoServer.AccettaTCP
             End If
+            If Not Me.serverUDP Is Nothing Then Me.serverUDP.Close()
             Log("RenrevoServerMT.PausaAccetta |" & vbCrLf & " Accettazione connessioni sospesa", TraceEventType.Information)
         End If
     End Sub

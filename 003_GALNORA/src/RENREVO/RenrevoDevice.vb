@@ -1,50 +1,3 @@
-Option Explicit On
-
-
-Namespace My
-
-    <Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(), _
-     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "11.0.0.0"), _
-     Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
-    Partial Friend NotInheritable Class MySettings
-        Inherits Global.System.Configuration.ApplicationSettingsBase
-
-        Private Shared defaultInstance As MySettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New MySettings), MySettings)
-
-#Region "My.Settings Auto-Save Functionality"
-#If _MyType = "WindowsForms" Then
-        Private Shared addedHandler As Boolean
-
-        Private Shared addedHandlerLockObject As New Object
-
-        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
-        Private Shared Sub AutoSaveSettings(ByVal sender As Global.System.Object, ByVal e As Global.System.EventArgs)
-            If My.Application.SaveMySettingsOnExit Then
-                My.Settings.Save()
-            End If
-        End Sub
-#End If
-#End Region
-
-        Public Shared ReadOnly Property [Default]() As MySettings
-            Get
-
-#If _MyType = "WindowsForms" Then
-                   If Not addedHandler Then
-                        SyncLock addedHandlerLockObject
-                            If Not addedHandler Then
-                                AddHandler My.Application.Shutdown, AddressOf AutoSaveSettings
-                                addedHandler = True
-                            End If
-                        End SyncLock
-                    End If
-#End If
-                Return defaultInstance
-            End Get
-        End Property
-    End Class
-End Namespace
-
 Namespace RENREVO
 Public Class RenrevoDevice
     Inherits Object
@@ -455,6 +408,7 @@ Public Class RenrevoDevice
                 If Not connection Is Nothing Then Connetti(False)
             End Try
         Loop While i > 0 And i < 2
+        If i > 0 Then rc = i
         Return rc
     End Function
 
@@ -633,6 +587,7 @@ Public Class RenrevoDevice
                 numOperazioni += 1
                 pwsMessaggio.ID = numOperazioni
                 server.Log("RenrevoDevice.EseguiTransazionePWS_UDP |" & vbCrLf & " (op." & numOperazioni & ") [" & Me.ID & "-" & server.portaUdp & "-" & Me.port & "] Ricevuto: " & pwsMessaggio.ToString, TraceEventType.Information, 0)
+                pwsMessaggio.stato = PWS.Messaggio.StatoMessaggio.InElaborazione
                 mexConScarto = Me.elaborazioneComandoPWS(pwsMessaggio)
                 If Not mexConScarto Is Nothing Then
                     Me.InviaComandoPWS_UDP(pwsMessaggio)
