@@ -59,3 +59,35 @@ Module Helpers
         Return True
     End Function
 End Module
+
+''' <summary>Un server su 127.0.0.1 con Tornello1, Base1 e Pistola1, ciascuno col suo dispositivo sostitutivo in ascolto.</summary>
+Public Class Impianto
+    Implements IDisposable
+    Public ReadOnly Server As RENREVO.RenrevoServerMT = NuovoServer("Tornello1", "127.0.0.2", "Base1", "127.0.0.3", "Pistola1", "127.0.0.4")
+    Public ReadOnly Tornello As DeviceStandIn = Dispositivo("tornello", "127.0.0.2", 1)
+    Public ReadOnly Base As DeviceStandIn = Dispositivo("base", "127.0.0.3", 2)
+    Public ReadOnly Pistola As DeviceStandIn = Dispositivo("pistola", "127.0.0.4", 3)
+
+    Public Sub New(Optional ByVal urlWebService As String = Nothing)
+        Server.serverMT = New MT.MTserver("", Date.Today, urlWebService, Logger)
+        Server.AccettaConnessioni()
+    End Sub
+
+    Private Function Dispositivo(ByVal tipo As String, ByVal ip As String, ByVal id As Byte) As DeviceStandIn
+        Dim d As New DeviceStandIn(tipo, ip, Server.portaTcp, id, "127.0.0.1", 100, Server.portaUdp)
+        d.Avvia()
+        Return d
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each d As DeviceStandIn In {Tornello, Base, Pistola}
+            d.Ferma()
+        Next
+        For Each c As RENREVO.Contenitore In Server.Contenitori
+            For Each d As RENREVO.RenrevoDevice In c.Dispositivi.Values
+                d.Disconnetti()
+            Next
+        Next
+        Server.Close()
+    End Sub
+End Class

@@ -1,6 +1,6 @@
 ''' <summary>Il controllo dei biglietti attraverso il proxy ElneTec e il web service sostitutivo.</summary>
-<Collection("Web service")>
 Public Class WebServiceTests
+    Inherits ConfigurazioneRipristinata
 
     Public Shared Function AvviaWebService(ByVal ParamArray biglietti As String()) As String
         Dim url As String = "http://127.0.0.1:" & PortaLibera() & "/MT/WS/Service.asmx"
