@@ -5,7 +5,14 @@ Imports System.Threading
 
 ''' <summary>Server e client di prova sulla loopback.</summary>
 Module Helpers
-    Public ReadOnly Logger As New Logging.Log("GALNORA.Tests")
+    Public ReadOnly Logger As Logging.Log = NuovoLogger()
+
+    ''' <summary>Un registro con un file suo, accanto a quello del servizio in prova.</summary>
+    Private Function NuovoLogger() As Logging.Log
+        Dim l As New Logging.Log("GALNORA.Tests")
+        l.DefaultFileLogWriter.BaseFileName = "GALNORA.Tests"
+        Return l
+    End Function
 
     Public Function PortaLibera() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)

@@ -65,6 +65,7 @@ Public Class DeviceStandIn
 
     Public Sub Avvia()
         tcp = New TcpListener(Indirizzo, Porta)
+        tcp.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         tcp.Start()
         InSottofondo(AddressOf AscoltaTcp)
         If Tipo = "pistola" Then
@@ -91,6 +92,7 @@ Public Class DeviceStandIn
         Try
             Do
                 Dim c As TcpClient = tcp.AcceptTcpClient()
+                Stampa("Connesso: " & c.Client.RemoteEndPoint.ToString)
                 collegamento = c
                 InSottofondo(Sub() Servi(c))
             Loop
