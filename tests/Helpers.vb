@@ -77,7 +77,9 @@ Public Class Impianto
 
     Public Sub New(Optional ByVal urlWebService As String = Nothing)
         Server.serverMT = New MT.MTserver("", Date.Today, urlWebService, Logger)
+        Server.PWS_timeout = 5000
         Server.AccettaConnessioni()
+        Attendi(Function() Server.serverTcp.Server.IsBound)
     End Sub
 
     Private Function Dispositivo(ByVal tipo As String, ByVal ip As String, ByVal id As Byte) As DeviceStandIn

@@ -128,9 +128,10 @@ Public Class DeviceStandIn
                 Loop
             Loop
         Catch ex As Exception
-            Stampa("Connessione: " & ex.Message)
+            Stampa("Errore: " & ex.Message)
         Finally
             c.Close()
+            Stampa("Connessione chiusa")
         End Try
     End Sub
 
@@ -165,6 +166,9 @@ Public Class DeviceStandIn
             Stampa("Risposta: " & risposta.ToString)
             Dim ack As Byte() = New Messaggio(2, risposta.src, ID, &H4B, 0, Nothing).ToPacchettoDati
             stream.Write(ack, 0, ack.Length)
+            ' il servizio chiude la connessione dopo la conferma
+            Do While stream.Read(buffer, 0, buffer.Length) > 0
+            Loop
             Return risposta
         End Using
     End Function

@@ -309,6 +309,7 @@ Public Class RenrevoDevice
             End If
         Else
             connection.Close()
+            connection = Nothing
         End If
     End Sub
 

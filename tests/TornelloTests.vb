@@ -1,0 +1,102 @@
+Imports GALNORA.RENREVO
+
+''' <summary>I tornelli: il server su 127.0.0.1 e il dispositivo sostitutivo su 127.0.0.2.</summary>
+Public Class TornelloTests
+    Inherits ConfigurazioneRipristinata
+
+    Private Shared Function Frame(ByVal fnc As Byte, ByVal dati As String) As Messaggio
+        Dim d As Byte() = Messaggio.String2Byte(dati)
+        Return New Messaggio(2, 100, 1, fnc, If(d Is Nothing, 0, d.Length), d)
+    End Function
+
+    Private Shared Function Dati(ByVal m As Messaggio) As String
+        Return m.fnc & ":" & m.Data2Hex
+    End Function
+
+    <Fact>
+    Public Sub BarcodeContatoriECheckDalTornello()
+        Using imp As New Impianto(WebServiceTests.AvviaWebService("111"))
+            Assert.Equal("86:11-05", Dati(imp.Tornello.InviaFrame(66, "111*")))
+            Assert.Equal("86:00-06", Dati(imp.Tornello.InviaFrame(66, "111*")))
+            Assert.Equal("75:", Dati(imp.Tornello.InviaFrame(&H43, "")))
+            Assert.Equal("63:", Dati(imp.Tornello.InviaFrame(&H55, "")))
+            Assert.Null(imp.Tornello.InviaFrame(&H76, "%48-1-2-0-3"))
+            Dim d As RenrevoDevice = imp.Server.GetDeviceIPByName("Tornello1")
+            Assert.Equal("258/3", d.Entrati & "/" & d.Usciti)
+            Assert.Equal(255, imp.Server.Presenti("C1"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RegoleDelleRisposte()
+        Dim s As RenrevoServerMT = NuovoServer("Tornello1", "127.0.0.2")
+        s.autoOK = True
+        Assert.Equal("86:11-05", Dati(s.elaborazioneComandoRENREVO(Frame(66, "123*"))))
+        s.autoOK = False
+        s.serverMT = New MT.MTserver("", Date.Today, Nothing, Logger)
+        Assert.Equal("86:11-05", Dati(s.elaborazioneComandoRENREVO(Frame(66, "00077270*"))))
+        ' esito diverso da 1 (qui TEST OK, 9): errore
+        Assert.Equal("86:00-06", Dati(s.elaborazioneComandoRENREVO(Frame(66, "5*"))))
+        ' web service non configurato: nessuna risposta
+        Assert.Null(s.elaborazioneComandoRENREVO(Frame(66, "123*")))
+        Assert.Null(s.elaborazioneComandoRENREVO(Frame(&H4B, "")))
+    End Sub
+
+    <Fact>
+    Public Sub DispositivoSpento()
+        Using imp As New Impianto
+            imp.Tornello.Ferma()
+            Assert.Equal(2, imp.Server.GetDeviceIPByName("Tornello1").Check())
+            Assert.Equal("Il dispositivo è spento o non risponde", imp.Server.elaborazioneComandoController({"RENREVO", "0", "Tornello1"})(0))
+            ' riacceso, risponde di nuovo
+            imp.Tornello.Avvia()
+            Assert.Equal("Dispositivi pronto", imp.Server.elaborazioneComandoController({"RENREVO", "0", "Tornello1"})(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AzzeraAllineaERegolaContatori()
+        Using imp As New Impianto
+            Dim d As RenrevoDevice = imp.Server.GetDeviceIPByName("Tornello1")
+            imp.Tornello.Entrati = 300
+            imp.Tornello.Usciti = 7
+            d.AllineaContatori()
+            Assert.Equal("300/7", d.Entrati & "/" & d.Usciti)
+            Assert.Equal(0, d.Azzera())
+            Assert.Equal("0/0/0", d.Entrati & "/" & d.Usciti & "/" & imp.Tornello.Entrati)
+            imp.Tornello.Entrati = 5
+            d.AllineaContatori()
+            imp.Server.RegolaPresentiContenitore(0, "+")
+            imp.Server.RegolaPresentiContenitore(0, "+")
+            imp.Server.RegolaPresentiContenitore(0, "-")
+            Assert.Equal(6, imp.Server.Presenti("C1"))
+            imp.Server.AzzeraContenitore(0)
+            Assert.Equal("0/0/0", imp.Server.Presenti("C1") & "/" & d.Entrati & "/" & imp.Tornello.Entrati)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClientRenrevo()
+        Dim porta As Integer = PortaLibera()
+        Dim tornello As New DeviceStandIn("tornello", "127.0.0.2", porta, 1, "127.0.0.1", 100, 0)
+        tornello.Avvia()
+        Try
+            Dim c As New RenrevoClient(100, porta, "127.0.0.2", Logger)
+            c.Avvia()
+            Assert.Equal(StatoClient.Connesso, c.stato)
+            Assert.Equal(New Messaggio(2, 1, 100, &H43, 0, Nothing).bcc.ToString, c.EseguiTransazione(2, 1, 100, &H43, 0, ""))
+            ' un frame già confermato dal dispositivo: EseguiTransazioneR ne legge la conferma e le risponde
+            Dim b As Byte() = New Messaggio(2, 1, 100, &HFF, 0, Nothing).ToPacchettoDati
+            c.connection.GetStream().Write(b, 0, b.Length)
+            c.EseguiTransazioneR(2, 0, 0, &H4B, 0, "")
+            Dim ricevuti = Function() tornello.Stampati.Where(Function(x) x.StartsWith("Ricevuto")).Select(Function(x) x.Substring(0, x.IndexOf(",DLEN")))
+            Assert.True(Attendi(Function() ricevuti().Count = 3))
+            Assert.Equal({"Ricevuto: STX=2,TRG=1,SRC=100,FNC=67", "Ricevuto: STX=2,TRG=1,SRC=100,FNC=255", "Ricevuto: STX=2,TRG=1,SRC=100,FNC=75"}, ricevuti())
+            c.Ferma()
+            Assert.Equal(StatoClient.Disconnesso, c.stato)
+        Finally
+            tornello.Ferma()
+        End Try
+    End Sub
+
+End Class
