@@ -309,7 +309,6 @@ Public Class RenrevoDevice
             End If
         Else
             connection.Close()
-            connection = Nothing
         End If
     End Sub
 
@@ -407,6 +406,7 @@ Public Class RenrevoDevice
                 i += 1
                 server.Log("RenrevoDevice.InviaComandoRENREVO |" & vbCrLf & " (op." & numOperazioni & ") Invia comando (" & i & "): " & ex.Message, TraceEventType.Warning, 0)
                 If Not connection Is Nothing Then Connetti(False)
+                connection = Nothing
             End Try
         Loop While i > 0 And i < 2
         If i > 0 Then rc = i
