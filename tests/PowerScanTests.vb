@@ -82,8 +82,11 @@ Public Class PowerScanTests
             t.Start()
             Assert.True(Mostra(imp.Base, "Display: 2#EEE<ESC>ETimeout - Riprovare<ESC>[7q<ESC>[8q<CR>"))
             Assert.Equal(Messaggio.StatoMessaggio.Timeout, nuovo.stato)
+            ' poi la chiamata fallisce: il messaggio lascia la tabella e la lettura seguente viene ricontrollata
+            lento.Stop()
+            Assert.True(t.Join(10000))
+            Assert.False(attivi.ContainsKey("EEE-2"))
         End Using
-        lento.Stop()
     End Sub
 
     <Fact>

@@ -507,7 +507,7 @@ Public Class RenrevoDevice
     'comandi ricevuti
     Public Function elaborazioneComandoPWS(ByRef mex_IN As PWS.Messaggio) As String
         Dim ris() As Object
-        Dim comandoPWS As String = ""
+        Dim comandoPWS As String = Nothing
         Try
             If Me.server.autoOK Then
                 ris = {1, "autoOK", 1}
