@@ -39,7 +39,7 @@ Public Class PowerScanTests
     Public Sub LettureDallaBase()
         Using imp As New Impianto(WebServiceTests.AvviaWebService("111"))
             Collega(imp)
-            Mostra(imp.Base, "Connesso")
+            Assert.True(Mostra(imp.Base, "Connesso"))
             imp.Base.InviaLettura("111")
             Assert.True(Mostra(imp.Base, "Display: 2#111<ESC>EAccesso Valido<ESC>EACCESSO VALIDO<ESC>[6q<CR>"))
             imp.Base.InviaLettura("999")
@@ -56,7 +56,7 @@ Public Class PowerScanTests
         lento.Start()
         Using imp As New Impianto("http://127.0.0.1:" & DirectCast(lento.LocalEndpoint, IPEndPoint).Port & "/")
             Dim d As RENREVO.RenrevoDevice = Collega(imp)
-            Mostra(imp.Base, "Connesso")
+            Assert.True(Mostra(imp.Base, "Connesso"))
             Dim attivi As SortedList(Of String, Messaggio) = imp.Server.MessaggiInElaborazione
             ' ancora in elaborazione
             attivi.Add("AAA-2", New Messaggio("2#AAA") With {.stato = Messaggio.StatoMessaggio.InElaborazione})

@@ -56,23 +56,29 @@ Public Class TornelloTests
 
     <Fact>
     Public Sub AzzeraAllineaERegolaContatori()
-        Using imp As New Impianto
-            Dim d As RenrevoDevice = imp.Server.GetDeviceIPByName("Tornello1")
-            imp.Tornello.Entrati = 300
-            imp.Tornello.Usciti = 7
+        ' solo il tornello nel contenitore: una base legge anche da sé, e un comando sincrono può perderne la risposta
+        Dim s As RenrevoServerMT = NuovoServer("Tornello1", "127.0.0.2")
+        Dim tornello As New DeviceStandIn("tornello", "127.0.0.2", s.portaTcp, 1, "127.0.0.1", 100, 0)
+        tornello.Avvia()
+        Try
+            Dim d As RenrevoDevice = s.Dispositivo(1)
+            tornello.Entrati = 300
+            tornello.Usciti = 7
             d.AllineaContatori()
             Assert.Equal("300/7", d.Entrati & "/" & d.Usciti)
             Assert.Equal(0, d.Azzera())
-            Assert.Equal("0/0/0", d.Entrati & "/" & d.Usciti & "/" & imp.Tornello.Entrati)
-            imp.Tornello.Entrati = 5
+            Assert.Equal("0/0/0", d.Entrati & "/" & d.Usciti & "/" & tornello.Entrati)
+            tornello.Entrati = 5
             d.AllineaContatori()
-            imp.Server.RegolaPresentiContenitore(0, "+")
-            imp.Server.RegolaPresentiContenitore(0, "+")
-            imp.Server.RegolaPresentiContenitore(0, "-")
-            Assert.Equal(6, imp.Server.Presenti("C1"))
-            imp.Server.AzzeraContenitore(0)
-            Assert.Equal("0/0/0", imp.Server.Presenti("C1") & "/" & d.Entrati & "/" & imp.Tornello.Entrati)
-        End Using
+            s.RegolaPresentiContenitore(0, "+")
+            s.RegolaPresentiContenitore(0, "+")
+            s.RegolaPresentiContenitore(0, "-")
+            Assert.Equal(6, s.Presenti("C1"))
+            s.AzzeraContenitore(0)
+            Assert.Equal("0/0/0", s.Presenti("C1") & "/" & d.Entrati & "/" & tornello.Entrati)
+        Finally
+            tornello.Ferma()
+        End Try
     End Sub
 
     <Fact>

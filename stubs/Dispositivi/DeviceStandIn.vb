@@ -92,8 +92,8 @@ Public Class DeviceStandIn
         Try
             Do
                 Dim c As TcpClient = tcp.AcceptTcpClient()
-                Stampa("Connesso: " & c.Client.RemoteEndPoint.ToString)
                 collegamento = c
+                Stampa("Connesso: " & c.Client.RemoteEndPoint.ToString)
                 InSottofondo(Sub() Servi(c))
             Loop
         Catch ex As Exception
