@@ -102,4 +102,12 @@ Public Class PowerScanTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PistolaPerTcp()
+        Using imp As New Impianto(WebServiceTests.AvviaWebService("111"))
+            imp.Pistola.InviaLettura("111", True)
+            Assert.True(Mostra(imp.Pistola, "Display: 3#111<ESC>EAccesso Valido<ESC>EACCESSO VALIDO<ESC>[6q<CR>"))
+        End Using
+    End Sub
+
 End Class

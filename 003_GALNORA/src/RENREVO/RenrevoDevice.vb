@@ -557,6 +557,7 @@ Public Class RenrevoDevice
             Dim r As Integer = stream.Read(outstream, 0, connection.ReceiveBufferSize)
 
             Dim mex_IN As PWS.Messaggio() = PWS.Messaggio.GetMessaggi(outstream)
+            Dim avviati As New List(Of Threading.Thread)
             SyncLock _lock
                 For Each pwsMessaggio As PWS.Messaggio In mex_IN
                     numOperazioni += 1
@@ -567,8 +568,10 @@ Public Class RenrevoDevice
                     t1.Name = Me.description & "@" & Me.ID & " - op." & pwsMessaggio.ID
                     t1.IsBackground = True
                     t1.Start()
+                    avviati.Add(t1)
                 Next
                 If Not description.StartsWith("Base") AndAlso Not connection Is Nothing AndAlso connection.Connected Then
+                    avviati.ForEach(Sub(t) t.Join())
                     Connetti(False)
                     server.numConnessioni -= 1
                 End If
