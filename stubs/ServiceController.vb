@@ -1,14 +1,15 @@
 ' STAND-IN: the Windows service control manager, which this machine lacks. GALNORA Controller (001)
 ' compiles this file in place of the framework's System.ServiceProcess.ServiceController, with only
-' what fMain uses. It hands on to mono-service, Linux's host for such services:
-'   Start            runs mono-service --debug on MT2CAservice.exe (path in GALNORA_SERVICE_EXE,
-'                    default ../../../../../002_GALNORA/src/bin/Debug/net48/MT2CAservice.exe from
-'                    the exe's folder), with the lock file GALNORA_SERVICE_LOCK (default
-'                    /tmp/<ServiceName>.lock)
+' what fMain uses. It hands on to the service host stand-in (stubs/Servizio/ServiceHostStandIn.exe):
+'   Start            runs mono ServiceHostStandIn.exe (path in GALNORA_SERVICE_HOST, default
+'                    ../../../../../stubs/Servizio/bin/Debug/net48/ServiceHostStandIn.exe from the
+'                    exe's folder) on MT2CAservice.exe (path in GALNORA_SERVICE_EXE, default
+'                    ../../../../../002_GALNORA/src/bin/Debug/net48/MT2CAservice.exe), with the lock
+'                    file GALNORA_SERVICE_LOCK (default /tmp/<ServiceName>.lock)
 '   Status           from the lock file: its pid alive is Running (Paused after Pause until
 '                    Continue), StartPending until the lock file appears after Start, else Stopped
-'   Stop/Pause/Continue  SIGTERM, SIGUSR1, SIGUSR2 to that pid
-'   ExecuteCommand   mono-service has no channel for custom commands: InvalidOperationException
+'   Stop/Pause/Continue/ExecuteCommand  "stop", "pause", "continue" or the number, a line into the
+'                    host's FIFO <lock file>.cmd; InvalidOperationException when not running
 Imports System.IO
 
 Namespace Global.System.ServiceProcess
@@ -57,7 +58,7 @@ Namespace Global.System.ServiceProcess
             End Get
         End Property
 
-        ''' <summary>Il pid scritto da mono-service nel file di lock, se il processo è vivo; altrimenti 0.</summary>
+        ''' <summary>Il pid scritto dall'host nel file di lock, se il processo è vivo; altrimenti 0.</summary>
         Private Function PidServizio() As Integer
             Try
                 Dim pid As Integer = CInt(File.ReadAllText(LockFile).Trim())
@@ -80,29 +81,36 @@ Namespace Global.System.ServiceProcess
             End If
         End Sub
 
-        Public Sub Start()
-            Dim exe As String = Environment.GetEnvironmentVariable("GALNORA_SERVICE_EXE")
-            If String.IsNullOrEmpty(exe) Then exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../002_GALNORA/src/bin/Debug/net48/MT2CAservice.exe")
+        ''' <summary>Il percorso nella variabile d'ambiente, altrimenti quello predefinito dalla cartella dell'exe.</summary>
+        Private Shared Function Programma(ByVal variabile As String, ByVal predefinito As String) As String
+            Dim exe As String = Environment.GetEnvironmentVariable(variabile)
+            If String.IsNullOrEmpty(exe) Then exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, predefinito)
             exe = Path.GetFullPath(exe)
-            If Not File.Exists(exe) Then Throw New InvalidOperationException("Servizio non trovato: " & exe)
+            If Not File.Exists(exe) Then Throw New InvalidOperationException("Programma non trovato: " & exe)
+            Return exe
+        End Function
+
+        Public Sub Start()
+            Dim host As String = Programma("GALNORA_SERVICE_HOST", "../../../../../stubs/Servizio/bin/Debug/net48/ServiceHostStandIn.exe")
+            Dim exe As String = Programma("GALNORA_SERVICE_EXE", "../../../../../002_GALNORA/src/bin/Debug/net48/MT2CAservice.exe")
             If File.Exists(LockFile) Then File.Delete(LockFile)
-            Dim info As New ProcessStartInfo("mono-service", String.Format("--debug -l:""{0}"" -d:""{1}"" ""{2}""", LockFile, Path.GetDirectoryName(exe), exe))
+            Dim info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" ""{2}""", host, exe, LockFile))
             info.UseShellExecute = False
             avvio = Process.Start(info)
             inPausa = False
             stato = ServiceControllerStatus.StartPending
         End Sub
 
-        Private Sub Segnale(ByVal nome As String)
-            Dim pid As Integer = PidServizio()
-            If pid = 0 Then Throw New InvalidOperationException("Il servizio " & ServiceName & " non è in esecuzione")
-            Using k As Process = Process.Start("kill", "-s " & nome & " " & pid)
-                k.WaitForExit()
+        ''' <summary>Una riga nella FIFO dei comandi dell'host.</summary>
+        Private Sub Segnale(ByVal riga As String)
+            If PidServizio() = 0 Then Throw New InvalidOperationException("Il servizio " & ServiceName & " non è in esecuzione")
+            Using w As New StreamWriter(New FileStream(LockFile & ".cmd", FileMode.Open, FileAccess.Write))
+                w.Write(riga & vbLf)
             End Using
         End Sub
 
         Public Sub [Stop]()
-            Segnale("TERM")
+            Segnale("stop")
             ' il processo termina dopo OnStop
             Dim limite As Date = Date.Now.AddSeconds(30)
             Do While PidServizio() <> 0 AndAlso Date.Now < limite
@@ -112,17 +120,17 @@ Namespace Global.System.ServiceProcess
         End Sub
 
         Public Sub Pause()
-            Segnale("USR1")
+            Segnale("pause")
             inPausa = True
         End Sub
 
         Public Sub [Continue]()
-            Segnale("USR2")
+            Segnale("continue")
             inPausa = False
         End Sub
 
         Public Sub ExecuteCommand(ByVal command As Integer)
-            Throw New InvalidOperationException("mono-service non ha un canale per i comandi personalizzati (" & command & ")")
+            Segnale(command.ToString())
         End Sub
 
         Public Sub Close()
