@@ -47,6 +47,13 @@ Public Class PowerScanTests
             ' lo stesso biglietto, già fatto entrare: negato con l'ora del primo passaggio
             imp.Base.InviaLettura("111")
             Assert.True(Mostra(imp.Base, "Display: 2#111<ESC>E^ Accesso Negato<ESC>ETU "))
+            ' due letture in un pacchetto, poi una più corta: la seconda non si rilegge
+            imp.Base.InviaLettura("222" & vbCr & "2#333")
+            Assert.True(Mostra(imp.Base, "Display: 2#333"))
+            imp.Base.InviaLettura("9")
+            Assert.True(Mostra(imp.Base, "Display: 2#9<ESC>ETEST OK"))
+            Threading.Thread.Sleep(1000)
+            Assert.Single(imp.Base.Stampati.Where(Function(x) x.StartsWith("Display: 2#333")))
         End Using
     End Sub
 

@@ -44,6 +44,19 @@ Public Class ServerTests
                 Assert.Equal(1, CInt(risposta.trg))
                 Assert.Equal(100, CInt(risposta.src))
             End Using
+            ' un client sconosciuto che chiude senza QUIT: il frame si legge una volta sola
+            Logger.DefaultFileLogWriter.Flush()
+            Dim inizio As Long = New IO.FileInfo(Logger.DefaultFileLogWriter.FullLogFileName).Length
+            Using c As TcpClient = Connetti(s.portaTcp, "127.0.0.9")
+                Dim ack As Byte() = New Messaggio(2, 100, 9, &H4B, 0, Nothing).ToPacchettoDati
+                c.GetStream().Write(ack, 0, ack.Length)
+            End Using
+            Threading.Thread.Sleep(500)
+            Logger.DefaultFileLogWriter.Flush()
+            Using registro As New IO.StreamReader(New IO.FileStream(Logger.DefaultFileLogWriter.FullLogFileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
+                registro.BaseStream.Seek(inizio, IO.SeekOrigin.Begin)
+                Assert.Single(registro.ReadToEnd().Split({vbLf}, StringSplitOptions.None).Where(Function(x) x.Contains("[127.0.0.9 - conn." & s.totConnessioni & "] Ricevuto")))
+            End Using
             s.PausaAccetta()
             Using c As TcpClient = Connetti(s.portaTcp, "127.0.0.2")
                 Dim check As Byte() = New Messaggio(2, 100, 1, &H43, 0, Nothing).ToPacchettoDati

@@ -7,6 +7,14 @@ Public Class ServiceTests
 
     Private Class ServizioInProva
         Inherits MT2CAservice
+        ''' <summary>Il server che il servizio lascia all'arresto, col suo registro.</summary>
+        Public Fermato As Object
+
+        Protected Overrides Sub OnStop()
+            Fermato = GetType(MT2CAservice).GetField("server", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Me)
+            MyBase.OnStop()
+        End Sub
+
         Public Sub Comando(ByVal evento As String, Optional ByVal codice As Integer = 0)
             Select Case evento
                 Case "start" : OnStart(New String() {})
@@ -14,9 +22,8 @@ Public Class ServiceTests
                 Case "continue" : OnContinue()
                 Case "custom" : OnCustomCommand(codice)
                 Case "stop"
-                    Dim server As Object = GetType(MT2CAservice).GetField("server", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Me)
                     OnStop()
-                    ChiudiRegistro(server)
+                    ChiudiRegistro(Fermato)
             End Select
         End Sub
     End Class
@@ -67,6 +74,25 @@ Public Class ServiceTests
         End Using
         ws.Ferma()
         Console.SetOut(New StreamWriter(Console.OpenStandardOutput()) With {.AutoFlush = True})
+    End Sub
+
+    <Fact>
+    Public Sub ImpostazioneNonValida()
+        ' la configurazione che il sistema di Mono tiene in memoria
+        Dim sistema As Object = GetType(Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim impostazione As Configuration.KeyValueConfigurationElement = DirectCast(sistema.GetType.GetProperty("Configuration", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(sistema), Configuration.Configuration).AppSettings.Settings("FreqPingServer")
+        impostazione.Value = "x"
+        Try
+            Using s As New ServizioInProva
+                ' l'errore finisce nel registro del servizio, che si ferma
+                s.Comando("start")
+                Dim registro As String = DirectCast(s.Fermato.GetType.GetField("logger", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(s.Fermato), Logging.Log).DefaultFileLogWriter.FullLogFileName
+                ChiudiRegistro(s.Fermato)
+                Assert.Contains("Errore durante l'avvio del servizio!", File.ReadAllText(registro))
+            End Using
+        Finally
+            impostazione.Value = "0"
+        End Try
     End Sub
 
     <Fact>

@@ -33,7 +33,7 @@ Public Class TornelloTests
         s.autoOK = True
         Assert.Equal("86:11-05", Dati(s.elaborazioneComandoRENREVO(Frame(66, "123*"))))
         s.autoOK = False
-        s.serverMT = New MT.MTserver("", Date.Today, Nothing, Logger)
+        s.serverMT = New MT.MTserver("", Date.Today, Nothing, Logger) With {.Passepartout = "00077270"}
         Assert.Equal("86:11-05", Dati(s.elaborazioneComandoRENREVO(Frame(66, "00077270*"))))
         ' esito diverso da 1 (qui TEST OK, 9): errore
         Assert.Equal("86:00-06", Dati(s.elaborazioneComandoRENREVO(Frame(66, "5*"))))
@@ -47,6 +47,12 @@ Public Class TornelloTests
         Using imp As New Impianto
             imp.Tornello.Ferma()
             Assert.Equal(2, imp.Server.GetDeviceIPByName("Tornello1").Check())
+            ' collegato ma muto: nessuna risposta entro il timeout
+            Dim muto As New TcpListener(IPAddress.Parse("127.0.0.2"), imp.Server.portaTcp)
+            muto.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
+            muto.Start()
+            Assert.Equal("Il dispositivo è spento o non risponde", imp.Server.elaborazioneComandoController({"RENREVO", "0", "Tornello1"})(0))
+            muto.Stop()
             Assert.Equal("Il dispositivo è spento o non risponde", imp.Server.elaborazioneComandoController({"RENREVO", "0", "Tornello1"})(0))
             ' riacceso, risponde di nuovo
             imp.Tornello.Avvia()
@@ -102,6 +108,54 @@ Public Class TornelloTests
             Assert.Equal(StatoClient.Disconnesso, c.stato)
         Finally
             tornello.Ferma()
+        End Try
+        ' una richiesta che arriva in due segmenti
+        Dim l As New TcpListener(IPAddress.Parse("127.0.0.2"), 0)
+        l.Start()
+        Dim client As New RenrevoClient(100, DirectCast(l.LocalEndpoint, IPEndPoint).Port, "127.0.0.2", Logger)
+        client.Avvia()
+        Using peer As TcpClient = l.AcceptTcpClient()
+            Dim richiesta As Byte() = New Messaggio(2, 100, 1, 66, 3, {49, 50, 51}).ToPacchettoDati
+            peer.GetStream().Write(richiesta, 0, 4)
+            Dim resto As New Threading.Thread(Sub()
+                                                  Threading.Thread.Sleep(200)
+                                                  peer.GetStream().Write(richiesta, 4, richiesta.Length - 4)
+                                              End Sub)
+            resto.Start()
+            client.EseguiTransazioneR(2, 0, 0, &H4B, 0, "")
+            Dim buf(255) As Byte
+            peer.GetStream().Read(buf, 0, buf.Length)
+            Assert.Equal("75:1", Dati(New Messaggio(buf)) & CInt(New Messaggio(buf).trg))
+        End Using
+        l.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub TornelloPerUdp()
+        Dim s As RenrevoServerMT = NuovoServer("Tornello1", "127.0.0.2")
+        Try
+            ' la porta UDP già occupata: l'UDP resta non accettato e il servizio continua
+            Using occupata As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+                occupata.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, False)
+                occupata.Bind(New IPEndPoint(IPAddress.Any, s.portaUdp))
+                s.AccettaUDP()
+                Assert.True(Attendi(Function() Not s.statoUDP))
+                Assert.Equal("Le connessioni UDP vengono ignorate", s.elaborazioneComandoController({"UDPSTATE"})(0))
+            End Using
+            s.AccettaUDP()
+            Assert.True(Attendi(Function() s.serverUDP IsNot Nothing))
+            Using tornello As New UdpClient(New IPEndPoint(IPAddress.Parse("127.0.0.2"), s.portaTcp))
+                tornello.Client.ReceiveTimeout = 5000
+                Dim servizio As New IPEndPoint(IPAddress.Loopback, s.portaUdp)
+                ' un datagramma guasto (BCC errato) non ferma l'ascolto
+                tornello.Send({2, 100, 1, &H43, 0, 99}, 6, servizio)
+                Dim check As Byte() = New Messaggio(2, 100, 1, &H43, 0, Nothing).ToPacchettoDati
+                tornello.Send(check, check.Length, servizio)
+                Dim da As New IPEndPoint(IPAddress.Any, 0)
+                Assert.Equal("75:", Dati(New Messaggio(tornello.Receive(da))))
+            End Using
+        Finally
+            s.Close()
         End Try
     End Sub
 

@@ -20,6 +20,9 @@ Public Class WebServiceTests
         Assert.Equal(0, mt.controlla("999", 0, "Tornello1", 0, True)(0))
         Assert.Equal("NON IMPLEMENTATO", mt.controlla("222", 0, "Tornello1", 0, False)(1))
         Assert.Equal(1, mt.controlla("222", 0, "Tornello1", 0, True)(0))
+        ' il passepartout solo se impostato: altrimenti lo controlla il web service
+        Assert.Equal(0, mt.controlla("00077270", 0, "", 0, True)(0))
+        mt.Passepartout = "00077270"
         Assert.Equal(New Object() {1, "PASSEPARTOUT", 1}, mt.controlla("00077270", 0, "", 0, True))
         Assert.Equal(New Object() {9, "TEST OK", 1}, mt.controlla("5", 0, "", 0, True))
         ' senza wsUrl il proxy resta sull'indirizzo predefinito, che non è configurato

@@ -23,7 +23,8 @@ Public Class WindowTests
 
     <Fact>
     Public Sub AvvioEMenu()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        ' la guida si trova accanto al programma, qualunque sia la cartella corrente
+        Environment.CurrentDirectory = IO.Path.GetTempPath()
         Using imp As New Impianto, f As fMain = Apri(imp.Server.portaTcp), d As New Dialoghi(f)
             Assert.Equal("Ferma Server", f.btnServer.Text)
             Assert.Equal("Ignora connessioni TCP", f.btnTCP.Text)
@@ -140,6 +141,7 @@ Public Class WindowTests
     <Fact>
     Public Sub GruppoWebService()
         Using imp As New Impianto(WebServiceTests.AvviaWebService("1000000001")), f As fMain = Apri(imp.Server.portaTcp)
+            imp.Server.serverMT.Passepartout = "00077270"
             Assert.Equal("Selezionare un dispositivo!", Esito(f.txtEsitoWS, f.btnValidate))
             f.cmbDeviceWS.SelectedIndex = 0
             Assert.Equal("Inserire un barcode!", Esito(f.txtEsitoWS, f.btnValidate))

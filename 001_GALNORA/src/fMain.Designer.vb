@@ -619,7 +619,7 @@ Partial Class fMain
         '
         Me.nudCustomCommand.Location = New System.Drawing.Point(102, 51)
         Me.nudCustomCommand.Margin = New System.Windows.Forms.Padding(2)
-        Me.nudCustomCommand.Maximum = New Decimal(New Integer() {256, 0, 0, 0})
+        Me.nudCustomCommand.Maximum = New Decimal(New Integer() {255, 0, 0, 0})
         Me.nudCustomCommand.Minimum = New Decimal(New Integer() {128, 0, 0, 0})
         Me.nudCustomCommand.Name = "nudCustomCommand"
         Me.nudCustomCommand.Size = New System.Drawing.Size(50, 20)

@@ -8,6 +8,8 @@ Public Class fMain
     Private networkStream As NetworkStream
     Private connesso As Boolean
     Private mantieniConnessione As Integer
+    ' i thread dei comandi condividono la connessione: uno alla volta
+    Private lockConnessione As New Object
     Private errore As Boolean
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -465,8 +467,13 @@ Public Class fMain
             ' Tells the service the session is ending before the local socket is released.
             Dim Writer As Byte() = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes("QUIT")
             Try
-                networkStream.Write(Writer, 0, Writer.Length)
-                scrivi("Inviato: QUIT")
+                ' QUIT ends the service's session, so it is sent only when no helper command holds it.
+                SyncLock lockConnessione
+                    If mantieniConnessione = 1 Then
+                        networkStream.Write(Writer, 0, Writer.Length)
+                        scrivi("Inviato: QUIT")
+                    End If
+                End SyncLock
             Catch msgEx As Exception
                 scrivi("Errore: " & msgEx.Message)
             Finally
@@ -513,57 +520,62 @@ Public Class fMain
     ''' the counter.
     ''' </summary>
     Private Function connetti() As Boolean
+        SyncLock lockConnessione
 
-        If connesso Then
+            If connesso Then
+                mantieniConnessione += 1
+                Return True
+            End If
+
+            tcpClient = New TcpClient()
+            Try
+                ' CInt on the port is inside the Try, so a non-numeric port returns False just like a
+                ' refused connection.
+                tcpClient.Connect(txtIp.Text, CInt(txtPort.Text))
+            Catch msgEx As Exception
+                tcpClient.Close()
+                Return False
+            End Try
+
+            networkStream = tcpClient.GetStream()
+
+            If Not networkStream.CanRead Then
+                tcpClient.Close()
+                Return False
+            End If
+
+            If Not networkStream.CanWrite Then
+                tcpClient.Close()
+                Return False
+            End If
+
+            connesso = True
             mantieniConnessione += 1
+
             Return True
-        End If
-
-        tcpClient = New TcpClient()
-        Try
-            ' CInt on the port is inside the Try, so a non-numeric port returns False just like a
-            ' refused connection.
-            tcpClient.Connect(txtIp.Text, CInt(txtPort.Text))
-        Catch msgEx As Exception
-            Return False
-        End Try
-
-        networkStream = tcpClient.GetStream()
-
-        If Not networkStream.CanRead Then
-            tcpClient.Close()
-            Return False
-        End If
-
-        If Not networkStream.CanWrite Then
-            tcpClient.Close()
-            Return False
-        End If
-
-        connesso = True
-        mantieniConnessione += 1
-
-        Return True
+        End SyncLock
 
     End Function
 
     Private Function disconnetti() As Boolean
+        SyncLock lockConnessione
 
-        If connesso Then
-            mantieniConnessione -= 1
-            ' The socket is closed only when the last holder releases it, so a manual connection
-            ' survives the helper commands run in the meantime.
-            If mantieniConnessione = 0 Then
-                Try
-                    tcpClient.Close()
-                    connesso = False
-                Catch msgEx As Exception
-                    Return False
-                End Try
+            If connesso Then
+                mantieniConnessione -= 1
+                ' The socket is closed only when the last holder releases it, so a manual connection
+                ' survives the helper commands run in the meantime.
+                If mantieniConnessione = 0 Then
+                    Try
+                        tcpClient.Close()
+                        connesso = False
+                    Catch msgEx As Exception
+                        Return False
+                    End Try
+                End If
             End If
-        End If
 
-        Return True
+            Return True
+        End SyncLock
 
     End Function
 
@@ -577,16 +589,19 @@ Public Class fMain
         Dim Writer As Byte() = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(msg)
 
         Try
-            networkStream.Write(Writer, 0, Writer.Length)
-            If waitRisp Then
-                ' Visual Basic array bounds are inclusive, so this holds ReceiveBufferSize + 1
-                ' bytes, while Read is given ReceiveBufferSize.
-                Dim Reader(tcpClient.ReceiveBufferSize) As Byte
-                Dim bytesRead As Integer = networkStream.Read(Reader, 0, CInt(tcpClient.ReceiveBufferSize))
-                Return System.Text.Encoding.GetEncoding("iso-8859-1").GetString(Reader, 0, bytesRead)
-            Else
-                Return ""
-            End If
+            ' the request and its reply, with no other thread's in between
+            SyncLock lockConnessione
+                networkStream.Write(Writer, 0, Writer.Length)
+                If waitRisp Then
+                    ' Visual Basic array bounds are inclusive, so this holds ReceiveBufferSize + 1
+                    ' bytes, while Read is given ReceiveBufferSize.
+                    Dim Reader(tcpClient.ReceiveBufferSize) As Byte
+                    Dim bytesRead As Integer = networkStream.Read(Reader, 0, CInt(tcpClient.ReceiveBufferSize))
+                    Return System.Text.Encoding.GetEncoding("iso-8859-1").GetString(Reader, 0, bytesRead)
+                Else
+                    Return ""
+                End If
+            End SyncLock
         Catch msgEx As Exception
             Return "Errore: " & msgEx.Message
         End Try
@@ -694,7 +709,7 @@ Public Class fMain
         Dim result As String = ""
 
         Try
-            If cmbDeviceRENREVO.SelectedItem Is Nothing Then
+            If dev Is Nothing Then
                 result = "Selezionare un dispositivo!"
             ElseIf val < 0 Then
                 result = "Selezionare un comando!"
@@ -722,7 +737,7 @@ Public Class fMain
 
         Dim sel As ComboBox = CType(sender, ComboBox)
 
-        If sel.SelectedText.Contains("Base") Then
+        If sel.GetItemText(sel.SelectedItem).Contains("Base") Then
             btnResetPWS.Enabled = False
         Else
             btnResetPWS.Enabled = True

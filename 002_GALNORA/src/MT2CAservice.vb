@@ -19,8 +19,9 @@ Public Class MT2CAservice
 
     Protected Overrides Sub OnStart(ByVal args() As String)
         Try
-            Inizializza()
+            ' il server (e il suo registro) prima delle impostazioni, così un loro errore viene registrato
             server = New MT2CAserver
+            Inizializza()
             If server IsNot Nothing Then
                 server.Log("MT2CAservice.OnStart |" & ControlChars.NewLine _
                            & " Il servizio si sta avviando", TraceEventType.Information)
@@ -50,6 +51,7 @@ Public Class MT2CAservice
             server.Log("MT2CAservice.OnStop |" & ControlChars.NewLine _
                        & " Il servizio si sta arrestando", TraceEventType.Information)
 
+            If keepAwakeTimer IsNot Nothing Then keepAwakeTimer.Stop()
             server.ascoltoStop()
             server = Nothing
 
@@ -205,14 +207,15 @@ Class MT2CAserver
     Dim logger As Logging.Log
 
     ''' <summary>
-    ''' Every exception is swallowed, so the instance can come back with serverMT or serverRENREVO still
-    ''' Nothing. Later calls on them then raise NullReferenceException in the caller.
+    ''' An exception is logged and swallowed, so the instance can come back with serverMT or
+    ''' serverRENREVO still Nothing. Later calls on them then raise NullReferenceException in the caller.
     ''' </summary>
     Public Sub New()
         Try
             logger = New Logging.Log
             serverMT = New MT.MTserver(ConfigurationManager.AppSettings.Item("LocalConnection"), Date.Today, ConfigurationManager.AppSettings.Item("wsUrl"), logger)
             serverRENREVO = New RENREVO.RenrevoServerMT(ConfigurationManager.AppSettings.Item("RENREVOServerID"), ConfigurationManager.AppSettings.Item("RENREVOServerTcpPort"), IPAddress.Any, ConfigurationManager.AppSettings.Item("RENREVOServerUdpPort"), logger)
+            serverMT.Passepartout = ConfigurationManager.AppSettings.Item("Passepartout")
             serverRENREVO.serverMT = serverMT
             serverRENREVO.sound = ConfigurationManager.AppSettings.Item("PWS_Sound")
             serverRENREVO.PWS_timeout = ConfigurationManager.AppSettings.Item("PWS_Timeout")
@@ -220,6 +223,7 @@ Class MT2CAserver
             ConfiguraControllori()
 
         Catch ex As Exception
+            Log("MT2CAserver.New |" & ControlChars.NewLine & " " & ex.Message, TraceEventType.Error)
         End Try
     End Sub
 
@@ -387,6 +391,8 @@ Class MT2CAserver
 
         Catch sockEx As SocketException
             EventLog.WriteEntry("MT2CAservice", "CustCmd : " & sockEx.ErrorCode)
+        Finally
+            listener.Stop()
         End Try
     End Sub
 End Class

@@ -9,6 +9,8 @@ Public Class MTserver
     Public DateEvento As Date
     Public logger As Logging.Log
     Public TimeLastCall As Long
+    ' biglietto passepartout (impostazione Passepartout); vuoto, nessun passepartout
+    Public Passepartout As String
     Sub New(ByVal connString As String, ByVal dataEvento As Date, ByVal wsUrl As String, ByVal logger As Logging.Log)
         Me.LocalConnString = connString
         Me.DateEvento = dataEvento
@@ -30,30 +32,31 @@ Public Class MTserver
     Public Sub AggiornaPresentiDispositivo(ByVal id As Integer, ByVal entrati As Integer, ByVal usciti As Integer, ByVal ora As Date)
 
         Try
-            Dim con As New SqlConnection(LocalConnString)
-            Dim cmd As New SqlCommand("CA_AggiornaPresenti", con)
-            cmd.CommandType = Data.CommandType.StoredProcedure
-            Dim param As New SqlParameter("@ID", Data.SqlDbType.Int)
-            param.Value = id
-            cmd.Parameters.Add(param)
-            param = New SqlParameter("@Entrati", Data.SqlDbType.Int)
-            param.Value = entrati
-            cmd.Parameters.Add(param)
-            param = New SqlParameter("@Usciti", Data.SqlDbType.Int)
-            param.Value = usciti
-            cmd.Parameters.Add(param)
-            param = New SqlParameter("@OraAggiornamento", Data.SqlDbType.Time, 7)
-            param.Value = ora.TimeOfDay
-            cmd.Parameters.Add(param)
+            Using con As New SqlConnection(LocalConnString)
+                Dim cmd As New SqlCommand("CA_AggiornaPresenti", con)
+                cmd.CommandType = Data.CommandType.StoredProcedure
+                Dim param As New SqlParameter("@ID", Data.SqlDbType.Int)
+                param.Value = id
+                cmd.Parameters.Add(param)
+                param = New SqlParameter("@Entrati", Data.SqlDbType.Int)
+                param.Value = entrati
+                cmd.Parameters.Add(param)
+                param = New SqlParameter("@Usciti", Data.SqlDbType.Int)
+                param.Value = usciti
+                cmd.Parameters.Add(param)
+                param = New SqlParameter("@OraAggiornamento", Data.SqlDbType.Time, 7)
+                param.Value = ora.TimeOfDay
+                cmd.Parameters.Add(param)
 
-            con.Open()
-            Dim cnt As Integer = cmd.ExecuteNonQuery
-            If cnt <> 1 Then
-                'Meseggio in modalità Standalone, in caso di interruzione della connessione
-                Log("MTserver.AggiornaPresentiDispositivo |" + Chr(13) + Chr(10) + " Nessun record modificato", TraceEventType.Warning)
+                con.Open()
+                Dim cnt As Integer = cmd.ExecuteNonQuery
+                If cnt <> 1 Then
+                    'Meseggio in modalità Standalone, in caso di interruzione della connessione
+                    Log("MTserver.AggiornaPresentiDispositivo |" + Chr(13) + Chr(10) + " Nessun record modificato", TraceEventType.Warning)
 
-            End If
-            con.Close()
+                End If
+                con.Close()
+            End Using
 
         Catch ex As Exception
             'Log errore
@@ -69,7 +72,7 @@ Public Class MTserver
         'TEST OK (9)
         'ACCESSO VALIDO (1)
 
-        If String.Compare(barcode, "00077270") = 0 Then
+        If Passepartout <> "" AndAlso String.Compare(barcode, Passepartout) = 0 Then
             Return {1, "PASSEPARTOUT", 1}
         ElseIf barcode.Length < 2 Then
             Return {9, "TEST OK", 1}
@@ -120,7 +123,7 @@ Public Class MTserver
         End Try
 
         If Not esito Is Nothing Then
-            ReDim Preserve esito(esito.Length + 1)
+            ReDim Preserve esito(esito.Length)
             esito(esito.Length - 1) = (TimeAfterCall - TimeBeforeCall) / 10000
 
         End If

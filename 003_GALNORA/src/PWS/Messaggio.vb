@@ -36,7 +36,8 @@ Public Class Messaggio
 
     Public Sub New(ByVal pacchetto_dati() As Byte)
         Me.New()
-        Dim fine As Integer = -1
+        ' senza CR il messaggio è tutto il pacchetto
+        Dim fine As Integer = pacchetto_dati.Length
         For i As Integer = 0 To pacchetto_dati.Length - 1
 
             If pacchetto_dati(i) = 13 Then

@@ -77,6 +77,8 @@ Public Class Messaggio
         Catch ex As Exception
             innerex = ex
         End Try
+        ' un pacchetto troncato non è un messaggio
+        If Not innerex Is Nothing Then Throw New Exception("Messaggio.New : Pacchetto incompleto", innerex)
         If bcc <> CalcolaBCC() Then
             Throw New Exception("Messaggio.New : Errore controllo BCC")
         End If

@@ -87,6 +87,7 @@ Public Class RenrevoClient
     Public Sub Connetti(ByVal confirm As Boolean)
 
         If confirm Then
+            If Not connection Is Nothing Then connection.Close()
             connection = New TcpClient
             connection.Connect(ip, porta)
         Else
@@ -113,7 +114,12 @@ Public Class RenrevoClient
             ' VB array bounds are inclusive, so the buffer holds ReceiveBufferSize + 1 bytes.
             Dim data_receive As Byte() = New [Byte](connection.Client.ReceiveBufferSize) {}
 
-            netStream.Read(data_receive, 0, connection.Client.ReceiveBufferSize)
+            ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
+            Dim letti, n As Integer
+            Do
+                n = netStream.Read(data_receive, letti, connection.Client.ReceiveBufferSize - letti)
+                letti += n
+            Loop While n > 0 AndAlso (letti < 5 OrElse letti < data_receive(4) + 6)
             ' A read failure or BCC mismatch in the reply is only logged, and the caller still
             ' gets a result.
             Dim messaggio_ricevuto As New Messaggio(data_receive)
@@ -136,7 +142,12 @@ Public Class RenrevoClient
 
         Dim data_receive As Byte() = New [Byte](connection.Client.ReceiveBufferSize) {}
 
-        networkStream.Read(data_receive, 0, connection.Client.ReceiveBufferSize)
+        ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
+        Dim letti, n As Integer
+        Do
+            n = networkStream.Read(data_receive, letti, connection.Client.ReceiveBufferSize - letti)
+            letti += n
+        Loop While n > 0 AndAlso (letti < 5 OrElse letti < data_receive(4) + 6)
         Dim messaggio_ricevuto As New Messaggio(data_receive)
 
         Log("RenrevoClient.EseguiTransazioneR |" & vbCrLf & " Ricevuto: " & messaggio_ricevuto.ToString, TraceEventType.Information, 0)

@@ -58,7 +58,11 @@ Public Class RenrevoDevice
         Try
 
             Dim r As Integer = connection.GetStream.EndRead(asyn)
-            Dim ones As PWS.Messaggio() = PWS.Messaggio.GetMessaggi(Me.receiveBytes)
+            ' 0 byte: la base ha chiuso la connessione, la riapre il keep-alive
+            If r = 0 Then Exit Sub
+            Dim letti(r - 1) As Byte
+            Array.Copy(Me.receiveBytes, letti, r)
+            Dim ones As PWS.Messaggio() = PWS.Messaggio.GetMessaggi(letti)
             For Each pwsMessaggio As PWS.Messaggio In ones
                 numOperazioni += 1
                 pwsMessaggio.ID = numOperazioni
@@ -88,7 +92,11 @@ Public Class RenrevoDevice
 
         'controllo messaggi ricevuti in precedenza (per apertura a impulso della base)
         Dim old_m As New PWS.Messaggio
-        If server.MessaggiInElaborazione.TryGetValue(m.barcode & "-" & m.source, old_m) AndAlso _
+        Dim trovato As Boolean
+        SyncLock server.MessaggiInElaborazione
+            trovato = server.MessaggiInElaborazione.TryGetValue(m.barcode & "-" & m.source, old_m)
+        End SyncLock
+        If trovato AndAlso _
             old_m.source = m.source AndAlso _
             (old_m.stato = PWS.Messaggio.StatoMessaggio.Elaborato OrElse old_m.stato = PWS.Messaggio.StatoMessaggio.NonInviato) Then
             SyncLock old_m
@@ -125,8 +133,8 @@ Public Class RenrevoDevice
                     ElseIf Not old_m.command.Contains(Chr(27) & "E^") Then
                         old_m.command = old_m.command.Insert(old_m.command.IndexOf(Chr(27) & "E") + 2, "^ ")
                     End If
+                    InviaComandoPWS(old_m)
                 End If
-                InviaComandoPWS(old_m)
             End SyncLock
         ElseIf Not old_m Is Nothing AndAlso _
                 (old_m.stato = PWS.Messaggio.StatoMessaggio.Nuovo OrElse old_m.stato = PWS.Messaggio.StatoMessaggio.InElaborazione OrElse _
@@ -141,7 +149,9 @@ Public Class RenrevoDevice
 
         ElseIf old_m Is Nothing OrElse old_m.stato <> PWS.Messaggio.StatoMessaggio.Timeout Then
             'aggiunge messaggio alla tabella degli "in Elaborazione"
-            server.MessaggiInElaborazione.Add(m.barcode & "-" & m.source, m)
+            SyncLock server.MessaggiInElaborazione
+                server.MessaggiInElaborazione(m.barcode & "-" & m.source) = m
+            End SyncLock
             Dim t1 As New Threading.Thread(Sub() timeoutThread(m))
             t1.Name = Me.description & "-timeout-op(" & m.ID & ")"
             t1.IsBackground = True
@@ -153,11 +163,13 @@ Public Class RenrevoDevice
                 SyncLock m
                     If Not mexConScarto Is Nothing Then
                         m.stato = PWS.Messaggio.StatoMessaggio.Elaborato
-                        m.command = mexConScarto.Insert(m.command.IndexOf(Chr(27) & "E") + 2, "* ")
+                        m.command = mexConScarto.Insert(mexConScarto.IndexOf(Chr(27) & "E") + 2, "* ")
                         m.tempo_fine = Date.Now.ToFileTimeUtc
                         m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
                     Else
-                        server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
+                        SyncLock server.MessaggiInElaborazione
+                            server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
+                        End SyncLock
                     End If
 
                 End SyncLock
@@ -172,10 +184,14 @@ Public Class RenrevoDevice
                             m.stato = PWS.Messaggio.StatoMessaggio.NonInviato
                         End If
                         If Not (m.command.Contains("Accesso Valido") OrElse (m.command.Contains("Accesso Negato") And m.command.Contains(Chr(27) & "ETU"))) Then
-                            server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
+                            SyncLock server.MessaggiInElaborazione
+                                server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
+                            End SyncLock
                         End If
                     Else
-                        server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
+                        SyncLock server.MessaggiInElaborazione
+                            server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
+                        End SyncLock
 
                     End If
                 End SyncLock
@@ -263,6 +279,7 @@ Public Class RenrevoDevice
                             Me.connection.GetStream.BeginRead(Me.receiveBytes, 0, 65000, Me.callback, vbNull)
                         End If
                     Catch ex As Exception
+                        If Not dev.connection Is Nothing Then dev.connection.Close()
                         dev.connection = Nothing
                         If Not dev.mantieniConnessioneLastMsg = "RenrevoDevice.MantieniConnessione |" & vbCrLf & " Errore connessione con " & Me.description & ": " & ex.Message Then
                             dev.mantieniConnessioneLastMsg = "RenrevoDevice.MantieniConnessione |" & vbCrLf & " Errore connessione con " & Me.description & ": " & ex.Message
@@ -277,6 +294,7 @@ Public Class RenrevoDevice
 
     Public Sub Connetti(ByVal confirm As Boolean)
         If confirm Then
+            If Not Me.connection Is Nothing Then Me.connection.Close()
             Me.connection = New Net.Sockets.TcpClient
             If description.StartsWith("Base") Then
                 Try
@@ -294,11 +312,14 @@ Public Class RenrevoDevice
                 End Try
 
 
-                Me.stato = True
-                Dim threadConnessione As New Threading.Thread(Sub() MantieniConnessione(Me))
-                threadConnessione.Name = Me.description
-                threadConnessione.IsBackground = True
-                threadConnessione.Start()
+                ' un keep-alive solo: quello già avviato resta finché stato è True
+                If Not Me.stato Then
+                    Me.stato = True
+                    Dim threadConnessione As New Threading.Thread(Sub() MantieniConnessione(Me))
+                    threadConnessione.Name = Me.description
+                    threadConnessione.IsBackground = True
+                    threadConnessione.Start()
+                End If
                 If Me.connected Then
                     Me.connection.GetStream.BeginRead(Me.receiveBytes, 0, 65000, Me.callback, vbNull)
                 End If
@@ -321,6 +342,8 @@ Public Class RenrevoDevice
             reply = pinger.Send(Me.ip)
         Catch ex As Exception
             Return False
+        Finally
+            pinger.Dispose()
         End Try
         If reply.Status = Net.NetworkInformation.IPStatus.Success Then
             Return True
@@ -386,7 +409,12 @@ Public Class RenrevoDevice
                         ti = 0
                     ElseIf stream.DataAvailable Then
                         Dim inStream() As Byte = New [Byte](0 To connection.ReceiveBufferSize - 1) {}
-                        stream.Read(inStream, 0, connection.ReceiveBufferSize)
+                        ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
+                        Dim letti As Integer = 0, n As Integer
+                        Do
+                            n = stream.Read(inStream, letti, connection.ReceiveBufferSize - letti)
+                            letti += n
+                        Loop While n > 0 AndAlso (letti < 5 OrElse letti < inStream(4) + 6)
                         mex_IN = New Messaggio(inStream)
                         If mex_IN.fnc = Asc("K") Then
                             server.Log("RenrevoDevice.InviaComandoRENREVO |" & vbCrLf & " (op." & numOperazioni & ") [" & ID & "-" & CType(connection.Client.LocalEndPoint, Net.IPEndPoint).Port & "-" & CType(connection.Client.RemoteEndPoint, Net.IPEndPoint).Port & "] Ricevuto ACK (" & server.timeout - ti & "): " & mex_IN.ToString, TraceEventType.Information, 0)
@@ -400,6 +428,8 @@ Public Class RenrevoDevice
                     Else
                         Threading.Thread.Sleep(20)
                         ti -= 20
+                        ' nessuna risposta entro il timeout (la risposta di una base collegata va alla sua lettura asincrona)
+                        If ti <= 0 AndAlso Not description.StartsWith("Base") Then rc = 1
                     End If
                 Loop While ti > 0
             Catch ex As Exception
@@ -480,7 +510,12 @@ Public Class RenrevoDevice
             stream.Write(ByteToSend, 0, ByteToSend.Length)
 
             Dim outstream() As Byte = New [Byte](0 To connection.ReceiveBufferSize) {}
-            stream.Read(outstream, 0, connection.ReceiveBufferSize)
+            ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
+            Dim letti, n As Integer
+            Do
+                n = stream.Read(outstream, letti, connection.ReceiveBufferSize - letti)
+                letti += n
+            Loop While n > 0 AndAlso (letti < 5 OrElse letti < outstream(4) + 6)
 
             Dim response As New Messaggio(outstream)
             server.elaborazioneComandoRENREVO(response)
@@ -573,7 +608,7 @@ Public Class RenrevoDevice
                 If Not description.StartsWith("Base") AndAlso Not connection Is Nothing AndAlso connection.Connected Then
                     avviati.ForEach(Sub(t) t.Join())
                     Connetti(False)
-                    server.numConnessioni -= 1
+                    Threading.Interlocked.Decrement(server.numConnessioni)
                 End If
             End SyncLock
 
@@ -624,6 +659,8 @@ Public Class RenrevoDevice
         Catch ex As Exception
             rc += 1
             server.Log("RenrevoDevice.InviaComandoPWS_UDP |" & vbCrLf & " (op." & mex_OUT.ID & ") Invia comando (" & rc & "): " & ex.Message, TraceEventType.Warning, 0)
+        Finally
+            sender.Close()
         End Try
         Return rc
     End Function

@@ -26,7 +26,7 @@ Partial Public Class RenrevoServerMT
                 Dim ipClient As String = DirectCast(client.Client.RemoteEndPoint, IPEndPoint).Address.ToString
                 Dim t As Thread
                 If (";" & elencoControllori).Contains(";" & ipClient & ";") Then
-                    numConnessioni += 1
+                    Interlocked.Increment(numConnessioni)
                     t = New Thread(Sub() EseguiTransazioneController(client))
                 ElseIf stato = StatoServer.Accetta OrElse stato = StatoServer.AccettaTCP Then
                     Dim d As RenrevoDevice = Nothing
@@ -38,7 +38,7 @@ Partial Public Class RenrevoServerMT
                     If d Is Nothing Then
                         t = New Thread(Sub() connessione(client))
                     Else
-                        numConnessioni += 1
+                        Interlocked.Increment(numConnessioni)
                         d.connection = client
                         If d.description.Contains("Pistola") Then
                             t = New Thread(AddressOf d.EseguiTransazionePWS)

@@ -122,6 +122,8 @@ Partial Public Class RenrevoServerMT
         Try
             Do While (Not stato = StatoServer.Fermo)
                 size = networkStream.Read(buffer, 0, tcpClient.ReceiveBufferSize)
+                ' 0 byte: il client ha chiuso la connessione
+                If size = 0 Then Exit Do
                 str = System.Text.Encoding.ASCII.GetString(buffer, 0, size)
                 If Not str = "QUIT" Then
                     msg_in = New Messaggio(buffer)
@@ -330,7 +332,8 @@ Partial Public Class RenrevoServerMT
                 str = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(returndata, 0, size)
                 params = str.Split(";"c)
                 Dim send_string As String = ""
-                If Not params(0) = "QUIT" Then
+                ' 0 byte: il controllore ha chiuso la connessione senza QUIT
+                If size > 0 AndAlso Not params(0) = "QUIT" Then
                     msgToSend = elaborazioneComandoController(params)
                     For index As Integer = 0 To msgToSend.Length - 1
                         send_string &= msgToSend(index)
@@ -351,7 +354,7 @@ Partial Public Class RenrevoServerMT
         Finally
             conn.Close()
             conn = Nothing
-            numConnessioni -= 1
+            Interlocked.Decrement(numConnessioni)
         End Try
     End Sub
 
@@ -660,7 +663,12 @@ Partial Public Class RenrevoServerMT
         Try
             networkStream = d.connection.GetStream()
             ReDim buffer(d.connection.ReceiveBufferSize - 1)
-            size = networkStream.Read(buffer, 0, d.connection.ReceiveBufferSize)
+            ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
+            Dim letti As Integer
+            Do
+                size = networkStream.Read(buffer, letti, d.connection.ReceiveBufferSize - letti)
+                letti += size
+            Loop While size > 0 AndAlso (letti < 5 OrElse letti < buffer(4) + 6)
             mex_in = New Messaggio(buffer)
             SyncLock d._lock
                 d.numOperazioni += 1
@@ -673,7 +681,7 @@ Partial Public Class RenrevoServerMT
                 If Not d.connection Is Nothing AndAlso d.connection.Connected Then
                     d.Connetti(False)
                 End If
-                numConnessioni -= 1
+                Interlocked.Decrement(numConnessioni)
             End SyncLock
         Catch ex As Exception
             Log("RenrevoServerMT.EseguiTransazioneRENREVO |" & vbCrLf & " (op." & d.numOperazioni & ") " & ex.Message, TraceEventType.Warning)
@@ -704,12 +712,12 @@ Partial Public Class RenrevoServerMT
     End Sub
 
     Sub StartUDPListener()
-        serverUDP = New UdpClient(portaUdp)
-        serverUDP.EnableBroadcast = True
         Dim EP As New IPEndPoint(IPAddress.Any, 0)
         Dim buffer() As Byte
         Dim comandoOK As Boolean
         Try
+            serverUDP = New UdpClient(portaUdp)
+            serverUDP.EnableBroadcast = True
             Log("RenrevoServerMT.StartUDPListener |" & vbCrLf & " In attesa di messaggi UDP sulla porta " & portaUdp & " ...", TraceEventType.Information)
             Do While (Me.stato = StatoServer.Accetta OrElse Me.stato = StatoServer.AccettaUDP)
                 buffer = serverUDP.Receive(EP)
@@ -728,11 +736,26 @@ Partial Public Class RenrevoServerMT
                                 t.Start(messaggi)
                                 Log("RenrevoServerMT.StartUDPListener |" & vbCrLf & " Ricevuto: " & System.Text.Encoding.ASCII.GetString(buffer, 0, buffer.Length), TraceEventType.Information)
                             Else
-                                Dim t As New System.Threading.Thread(AddressOf elaborazioneComandoRENREVO)
+                                ' la risposta torna al dispositivo per UDP, come per le pistole
+                                Dim device As RenrevoDevice = d.Value
+                                Dim t As New System.Threading.Thread(Sub(dati)
+                                                                         Try
+                                                                             Dim mex_in As New Messaggio(CType(dati, Byte()))
+                                                                             Log("RenrevoServerMT.StartUDPListener |" & vbCrLf & " Ricevuto: " & mex_in.ToString, TraceEventType.Information)
+                                                                             Dim mex_out As Messaggio = elaborazioneComandoRENREVO(mex_in)
+                                                                             If Not mex_out Is Nothing Then
+                                                                                 Dim bOut As Byte() = mex_out.ToPacchettoDati
+                                                                                 Using sender As New UdpClient
+                                                                                     sender.Send(bOut, bOut.Length, New IPEndPoint(device.ip, device.port))
+                                                                                 End Using
+                                                                                 Log("RenrevoServerMT.StartUDPListener |" & vbCrLf & " Inviato: " & mex_out.ToString, TraceEventType.Information)
+                                                                             End If
+                                                                         Catch ex As Exception
+                                                                             Log("RenrevoServerMT.StartUDPListener |" & vbCrLf & " " & ex.Message, TraceEventType.Warning)
+                                                                         End Try
+                                                                     End Sub)
                                 t.Name = d.Value.description
-                                Dim mex_in As New Messaggio(buffer)
-                                t.Start(mex_in)
-                                Log("RenrevoServerMT.StartUDPListener |" & vbCrLf & " Ricevuto: " & mex_in.ToString, TraceEventType.Information)
+                                t.Start(buffer)
                             End If
 
                             comandoOK = True
@@ -746,8 +769,13 @@ Partial Public Class RenrevoServerMT
                 End If
             Loop
         Catch ex As Exception
+            ' un errore, non la sospensione: l'UDP risulta di nuovo non accettato
+            If Me.stato = StatoServer.Accetta OrElse Me.stato = StatoServer.AccettaUDP Then
+                Log("RenrevoServerMT.StartUDPListener |" & vbCrLf & " " & ex.Message, TraceEventType.Warning)
+                PausaAccettaUDP()
+            End If
         Finally
-            serverUDP.Close()
+            If Not serverUDP Is Nothing Then serverUDP.Close()
             statoUDP = False
         End Try
     End Sub
@@ -812,8 +840,11 @@ Partial Public Class RenrevoServerMT
                 Dim out As Integer = dd.Value.Azzera
                 If out = 0 Then
                     Log("RenrevoServerMT.AzzeraContenitore |" & vbCrLf & " Dispositivo " & dd.Value.description & " azzerato", TraceEventType.Information)
+                Else
+                    Log("RenrevoServerMT.AzzeraContenitore |" & vbCrLf & " Dispositivo " & dd.Value.description & " non azzerato", TraceEventType.Warning)
                 End If
             Catch ex As Exception
+                Log("RenrevoServerMT.AzzeraContenitore |" & vbCrLf & " " & ex.Message, TraceEventType.Warning)
             End Try
         Next
     End Sub
