@@ -8,7 +8,7 @@ Public Class fMain
     Private networkStream As NetworkStream
     Private connesso As Boolean
     Private mantieniConnessione As Integer
-    ' i thread dei comandi condividono la connessione: uno alla volta
+    ' The command threads share one connection: one request and its reply at a time.
     Private lockConnessione As New Object
     Private errore As Boolean
 

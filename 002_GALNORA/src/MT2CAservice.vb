@@ -19,7 +19,7 @@ Public Class MT2CAservice
 
     Protected Overrides Sub OnStart(ByVal args() As String)
         Try
-            ' il server (e il suo registro) prima delle impostazioni, così un loro errore viene registrato
+            ' The server, and so its log, comes before the settings, so that an error in them is logged.
             server = New MT2CAserver
             Inizializza()
             If server IsNot Nothing Then
