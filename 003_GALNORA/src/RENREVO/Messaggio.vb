@@ -84,6 +84,19 @@ Public Class Messaggio
         End If
     End Sub
 
+    ''' <summary>
+    ''' Legge da stream in buffer finché il frame (DLEN + 6 byte) è completo o la connessione si
+    ''' chiude, al più massimo byte; restituisce i byte letti.
+    ''' </summary>
+    Public Shared Function LeggiFrame(ByVal stream As IO.Stream, ByVal buffer() As Byte, ByVal massimo As Integer) As Integer
+        Dim letti, n As Integer
+        Do
+            n = stream.Read(buffer, letti, massimo - letti)
+            letti += n
+        Loop While n > 0 AndAlso (letti < 5 OrElse letti < buffer(4) + 6)
+        Return letti
+    End Function
+
     Public Function ToPacchettoDati() As Byte()
         Dim pacchetto_dati((6 + dlen - 1)) As Byte
         pacchetto_dati(0) = Me.stx

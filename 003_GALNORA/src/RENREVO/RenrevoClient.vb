@@ -114,12 +114,7 @@ Public Class RenrevoClient
             ' VB array bounds are inclusive, so the buffer holds ReceiveBufferSize + 1 bytes.
             Dim data_receive As Byte() = New [Byte](connection.Client.ReceiveBufferSize) {}
 
-            ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
-            Dim letti, n As Integer
-            Do
-                n = netStream.Read(data_receive, letti, connection.Client.ReceiveBufferSize - letti)
-                letti += n
-            Loop While n > 0 AndAlso (letti < 5 OrElse letti < data_receive(4) + 6)
+            RENREVO.Messaggio.LeggiFrame(netStream, data_receive, connection.Client.ReceiveBufferSize)
             ' A read failure or BCC mismatch in the reply is only logged, and the caller still
             ' gets a result.
             Dim messaggio_ricevuto As New Messaggio(data_receive)
@@ -142,12 +137,7 @@ Public Class RenrevoClient
 
         Dim data_receive As Byte() = New [Byte](connection.Client.ReceiveBufferSize) {}
 
-        ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
-        Dim letti, n As Integer
-        Do
-            n = networkStream.Read(data_receive, letti, connection.Client.ReceiveBufferSize - letti)
-            letti += n
-        Loop While n > 0 AndAlso (letti < 5 OrElse letti < data_receive(4) + 6)
+        RENREVO.Messaggio.LeggiFrame(networkStream, data_receive, connection.Client.ReceiveBufferSize)
         Dim messaggio_ricevuto As New Messaggio(data_receive)
 
         Log("RenrevoClient.EseguiTransazioneR |" & vbCrLf & " Ricevuto: " & messaggio_ricevuto.ToString, TraceEventType.Information, 0)

@@ -409,12 +409,7 @@ Public Class RenrevoDevice
                         ti = 0
                     ElseIf stream.DataAvailable Then
                         Dim inStream() As Byte = New [Byte](0 To connection.ReceiveBufferSize - 1) {}
-                        ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
-                        Dim letti As Integer = 0, n As Integer
-                        Do
-                            n = stream.Read(inStream, letti, connection.ReceiveBufferSize - letti)
-                            letti += n
-                        Loop While n > 0 AndAlso (letti < 5 OrElse letti < inStream(4) + 6)
+                        Messaggio.LeggiFrame(stream, inStream, connection.ReceiveBufferSize)
                         mex_IN = New Messaggio(inStream)
                         If mex_IN.fnc = Asc("K") Then
                             server.Log("RenrevoDevice.InviaComandoRENREVO |" & vbCrLf & " (op." & numOperazioni & ") [" & ID & "-" & CType(connection.Client.LocalEndPoint, Net.IPEndPoint).Port & "-" & CType(connection.Client.RemoteEndPoint, Net.IPEndPoint).Port & "] Ricevuto ACK (" & server.timeout - ti & "): " & mex_IN.ToString, TraceEventType.Information, 0)
@@ -510,12 +505,7 @@ Public Class RenrevoDevice
             stream.Write(ByteToSend, 0, ByteToSend.Length)
 
             Dim outstream() As Byte = New [Byte](0 To connection.ReceiveBufferSize) {}
-            ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
-            Dim letti, n As Integer
-            Do
-                n = stream.Read(outstream, letti, connection.ReceiveBufferSize - letti)
-                letti += n
-            Loop While n > 0 AndAlso (letti < 5 OrElse letti < outstream(4) + 6)
+            Messaggio.LeggiFrame(stream, outstream, connection.ReceiveBufferSize)
 
             Dim response As New Messaggio(outstream)
             server.elaborazioneComandoRENREVO(response)

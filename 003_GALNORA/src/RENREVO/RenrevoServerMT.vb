@@ -663,12 +663,7 @@ Partial Public Class RenrevoServerMT
         Try
             networkStream = d.connection.GetStream()
             ReDim buffer(d.connection.ReceiveBufferSize - 1)
-            ' legge finché il frame (DLEN + 6 byte) è completo o la connessione si chiude
-            Dim letti As Integer
-            Do
-                size = networkStream.Read(buffer, letti, d.connection.ReceiveBufferSize - letti)
-                letti += size
-            Loop While size > 0 AndAlso (letti < 5 OrElse letti < buffer(4) + 6)
+            size = Messaggio.LeggiFrame(networkStream, buffer, d.connection.ReceiveBufferSize)
             mex_in = New Messaggio(buffer)
             SyncLock d._lock
                 d.numOperazioni += 1
