@@ -63,7 +63,7 @@ Public Class Messaggio
     End Sub
 
     Public Sub New(ByVal pacchetto_dati() As Byte)
-        Dim innerex As Exception
+        Dim innerex As Exception = Nothing
         Try
             Me.stx = pacchetto_dati(0)
             Me.trg = pacchetto_dati(1)
