@@ -6,7 +6,7 @@ Public Class PowerScanTests
 
     Private Shared Function Collega(ByVal imp As Impianto) As RENREVO.RenrevoDevice
         Assert.Equal("La connessione con i dispositivi server è stata impostata", imp.Server.elaborazioneComandoController({"CLIENTMODECONNECT"})(0))
-        Return imp.Server.GetDeviceIPByName("Base1")
+        Return imp.Server.GetDeviceByName("Base1")
     End Function
 
     ''' <summary>Attende sul display del dispositivo una riga che inizia così (ESC scritto come nel dispositivo).</summary>

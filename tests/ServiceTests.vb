@@ -103,7 +103,7 @@ Public Class ServiceTests
             Dim stati As New List(Of String)
             For Each codice As Integer In {140, 150, 131, 160, 130, 130, 141, 140, 150, 151, 999, 160, 161, 131}
                 srv.CustomCommand(codice)
-                stati.Add(srv.serverRENREVO.stato.ToString & If(codice = 160, "/" & srv.serverRENREVO.GetDeviceIPByName("Base1").stato, ""))
+                stati.Add(srv.serverRENREVO.stato.ToString & If(codice = 160, "/" & srv.serverRENREVO.GetDeviceByName("Base1").stato, ""))
             Next
             Assert.Equal({"Fermo", "Fermo", "Fermo", "Fermo/False", "AccettaTCP", "AccettaTCP", "NonAccetta", "AccettaTCP", "Accetta", "AccettaTCP", "AccettaTCP", "AccettaTCP/True", "AccettaTCP", "Fermo"}, stati)
         Finally

@@ -21,7 +21,7 @@ Public Class TornelloTests
             Assert.Equal("75:", Dati(imp.Tornello.InviaFrame(&H43, "")))
             Assert.Equal("63:", Dati(imp.Tornello.InviaFrame(&H55, "")))
             Assert.Null(imp.Tornello.InviaFrame(&H76, "%48-1-2-0-3"))
-            Dim d As RenrevoDevice = imp.Server.GetDeviceIPByName("Tornello1")
+            Dim d As RenrevoDevice = imp.Server.GetDeviceByName("Tornello1")
             Assert.Equal("258/3", d.Entrati & "/" & d.Usciti)
             Assert.Equal(255, imp.Server.Presenti("C1"))
         End Using
@@ -46,7 +46,7 @@ Public Class TornelloTests
     Public Sub DispositivoSpento()
         Using imp As New Impianto
             imp.Tornello.Ferma()
-            Assert.Equal(2, imp.Server.GetDeviceIPByName("Tornello1").Check())
+            Assert.Equal(2, imp.Server.GetDeviceByName("Tornello1").Check())
             ' collegato ma muto: nessuna risposta entro il timeout
             Dim muto As New TcpListener(IPAddress.Parse("127.0.0.2"), imp.Server.portaTcp)
             muto.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)

@@ -72,10 +72,10 @@ Public Class WindowTests
             f.btnServerDevices.PerformClick()
             Assert.EndsWith("La connessione con i dispositivi server è stata impostata", d.Ultimo)
             Assert.Equal("Disconnetti dai dispositi server", f.btnServerDevices.Text)
-            Assert.True(imp.Server.GetDeviceIPByName("Base1").connected)
+            Assert.True(imp.Server.GetDeviceByName("Base1").connected)
             f.btnServerDevices.PerformClick()
             Assert.EndsWith("I dispositivi server sono stati disconnessi", d.Ultimo)
-            Assert.False(imp.Server.GetDeviceIPByName("Base1").connected)
+            Assert.False(imp.Server.GetDeviceByName("Base1").connected)
 
             ' fermato il server, solo la connessione tenuta aperta dal gruppo TCP/IP può riavviarlo
             f.btnConnection.PerformClick()

@@ -52,7 +52,7 @@ Public Class MTserver
                 Dim cnt As Integer = cmd.ExecuteNonQuery
                 If cnt <> 1 Then
                     'Meseggio in modalità Standalone, in caso di interruzione della connessione
-                    Log("MTserver.AggiornaPresentiDispositivo |" + Chr(13) + Chr(10) + " Nessun record modificato", TraceEventType.Warning)
+                    Log("MTserver.AggiornaPresentiDispositivo |" + vbCrLf + " Nessun record modificato", TraceEventType.Warning)
 
                 End If
                 con.Close()
@@ -60,7 +60,7 @@ Public Class MTserver
 
         Catch ex As Exception
             'Log errore
-            Log("MTserver.AggiornaPresentiDispositivo |" + Chr(13) + Chr(10) + " Errore DB: " + ex.ToString, TraceEventType.Warning)
+            Log("MTserver.AggiornaPresentiDispositivo |" + vbCrLf + " Errore DB: " + ex.ToString, TraceEventType.Warning)
         End Try
 
 
@@ -84,7 +84,7 @@ Public Class MTserver
         Dim esito As Object()
         Try
             If Not (ModalitaCA = 1) Then
-                Log("MTserver.controlla |" + Chr(13) + Chr(10) + " Controllo accessi in locale non abilitato", TraceEventType.Warning)
+                Log("MTserver.controlla |" + vbCrLf + " Controllo accessi in locale non abilitato", TraceEventType.Warning)
             Else
                 TimeLastCall = Date.Now.ToFileTimeUtc
                 Dim ws As New GALNORA.ElneTec.Service
@@ -112,13 +112,13 @@ Public Class MTserver
             End If
 
             If esito(0) = 1 Then
-                Log("RENREVO.controlla |" + Chr(13) + Chr(10) + " " + CStr((TimeAfterCall - TimeBeforeCall) / 10000) + "ms, biglietto " + barcode + " valido" & IIf(Convalida, " e annullato", ""), TraceEventType.Information)
+                Log("RENREVO.controlla |" + vbCrLf + " " + CStr((TimeAfterCall - TimeBeforeCall) / 10000) + "ms, biglietto " + barcode + " valido" & IIf(Convalida, " e annullato", ""), TraceEventType.Information)
             Else
 
-                Log("RENREVO.controlla |" + Chr(13) + Chr(10) + " " + CStr((TimeAfterCall - TimeBeforeCall) / 10000) + "ms, biglietto " + barcode + " non valido", TraceEventType.Information)
+                Log("RENREVO.controlla |" + vbCrLf + " " + CStr((TimeAfterCall - TimeBeforeCall) / 10000) + "ms, biglietto " + barcode + " non valido", TraceEventType.Information)
             End If
         Catch ex As Exception
-            Log("MTserver.Controlla |" + Chr(13) + Chr(10) + " " + ex.Message, TraceEventType.Warning)
+            Log("MTserver.Controlla |" + vbCrLf + " " + ex.Message, TraceEventType.Warning)
 
         End Try
 
@@ -143,12 +143,12 @@ Public Class MTserver
 
 
             ws.AccessoAvvenuto("0123456789", 0, "", 0)
-            Log("MTserver.KeepAwake |" + Chr(13) + Chr(10) + " Keep awake!", TraceEventType.Verbose)
+            Log("MTserver.KeepAwake |" + vbCrLf + " Keep awake!", TraceEventType.Verbose)
             TimeLastCall = Date.Now.ToFileTimeUtc
 
         Catch ex As Exception
             'Log errore
-            Log("MTserver.KeepAwake |" + Chr(13) + Chr(10) + " " + ex.Message, TraceEventType.Warning)
+            Log("MTserver.KeepAwake |" + vbCrLf + " " + ex.Message, TraceEventType.Warning)
 
         End Try
 

@@ -17,7 +17,7 @@ Public Class Messaggio
     Public barcode As String
     Public command As String
     Public tempo As Long
-    Public tempo_inzio As Long
+    Public tempo_inizio As Long
     Public tempo_fine As Long
     Public stato As StatoMessaggio
 
@@ -27,7 +27,7 @@ Public Class Messaggio
         barcode = ""
         command = ""
         tempo = 0
-        tempo_inzio = Date.Now.ToFileTimeUtc
+        tempo_inizio = Date.Now.ToFileTimeUtc
         tempo_fine = Nothing
         stato = StatoMessaggio.Nuovo
 
@@ -74,12 +74,12 @@ Public Class Messaggio
 
     Public Shared Function GetMessaggi(ByVal pacchetto_dati() As Byte) As Messaggio()
         Dim mex(-1) As Messaggio
-        Dim data As String = System.Text.Encoding.ASCII.GetString(pacchetto_dati, 0, pacchetto_dati.Length).Replace(Chr(10), "")
-        Dim index As Integer = InStrRev(data, Chr(13)) - 1
+        Dim data As String = System.Text.Encoding.ASCII.GetString(pacchetto_dati, 0, pacchetto_dati.Length).Replace(vbLf, "")
+        Dim index As Integer = InStrRev(data, vbCr) - 1
         If index > -1 Then
             data = data.Remove(index)
         End If
-        For Each s As String In data.Split(New Char() {Chr(13)})
+        For Each s As String In data.Split(New Char() {ControlChars.Cr})
 
             If s.Contains("#") Then
                 ReDim Preserve mex(mex.Length)
@@ -103,7 +103,7 @@ Public Class Messaggio
                                   ESC + "[1q" +
                                   ESC + "[0q" +
                                   ESC + "[0q" +
-                                  ESC + "[6q" + Chr(13)
+                                  ESC + "[6q" + vbCr
 
 
                     
@@ -114,7 +114,7 @@ Public Class Messaggio
             Me.command = ESC + "EAccesso Negato" +
                          ESC + "[4q" +
                          ESC + "[7q" +
-                         ESC + "[8q" + Chr(13)
+                         ESC + "[8q" + vbCr
 
 
         End If

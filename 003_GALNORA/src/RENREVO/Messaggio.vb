@@ -155,7 +155,6 @@ Public Class Messaggio
     End Function
 
     Public Function Byte2String() As String
-        Dim enc As New UTF8Encoding
         Return Encoding.UTF8.GetString(Me.data, 0, Me.dlen)
     End Function
 
@@ -167,11 +166,7 @@ Public Class Messaggio
             Throw New Exception("Messaggio.Byte2Barcode : Barcode non trovato")
         End If
 
-        If res.Length > 1 Then
-            Return res(0)
-        Else
-            Return res(0)
-        End If
+        Return res(0)
     End Function
 
     Public Function Data2Hex() As String

@@ -45,11 +45,9 @@ Public Class RenrevoClient
     ''' </summary>
     Public Sub Avvia()
         connection = New TcpClient
-        Dim innerEx As Exception
         Try
             connection.Connect(ip, porta)
         Catch ex As Exception
-            innerEx = ex
             Log("RenrevoClient.Avvia |" & vbCrLf & " " & ex.ToString, TraceEventType.Warning, 0)
             Exit Sub
         End Try
@@ -99,10 +97,7 @@ Public Class RenrevoClient
 
     Public Overloads Function EseguiTransazione(ByVal stx As Byte, ByVal trg As Byte, ByVal src As Byte, ByVal fnc As Byte, ByVal dlen As Byte, ByVal data As String) As String
         ' Reconnects when there is no live connection, so this can be called without Avvia.
-        If (Not (connection Is Nothing)) AndAlso connection.Connected Then
-        Else
-            Connetti(True)
-        End If
+        If connection Is Nothing OrElse Not connection.Connected Then Connetti(True)
         Dim netStream As NetworkStream = connection.GetStream
         Dim messaggio As New Messaggio(stx, trg, src, fnc, dlen, Messaggio.String2Byte(data))
         Dim pacchettodati() As Byte = messaggio.ToPacchettoDati
@@ -119,7 +114,7 @@ Public Class RenrevoClient
             ' gets a result.
             Dim messaggio_ricevuto As New Messaggio(data_receive)
 
-            Log("RenrevoClient.EseguiTransazioni |" & vbCrLf & " Ricevuto: " & messaggio_ricevuto.ToString, TraceEventType.Information, 0)
+            Log("RenrevoClient.EseguiTransazione |" & vbCrLf & " Ricevuto: " & messaggio_ricevuto.ToString, TraceEventType.Information, 0)
         Catch ex As Exception
             Log("RenrevoClient.EseguiTransazione |" & vbCrLf & " [errore di ricezione] " & ex.Message, TraceEventType.Warning, 0)
         End Try

@@ -1,6 +1,5 @@
 Namespace RENREVO
 Public Class RenrevoDevice
-    Inherits Object
 
 #Region "variabili"
     'anagrafica
@@ -26,7 +25,7 @@ Public Class RenrevoDevice
 
 #End Region
 
-    Public callback As New AsyncCallback(AddressOf ac)
+    Public callback As New AsyncCallback(AddressOf LetturaCompletata)
     Public receiveBytes(65000) As Byte
     Public numOperazioni As Integer
     Public _lock As New Object()
@@ -54,7 +53,7 @@ Public Class RenrevoDevice
         Me.numOperazioni = 0
     End Sub
 
-    Public Sub ac(ByVal asyn As IAsyncResult)
+    Public Sub LetturaCompletata(ByVal asyn As IAsyncResult)
         Try
 
             Dim r As Integer = connection.GetStream.EndRead(asyn)
@@ -62,11 +61,11 @@ Public Class RenrevoDevice
             If r = 0 Then Exit Sub
             Dim letti(r - 1) As Byte
             Array.Copy(Me.receiveBytes, letti, r)
-            Dim ones As PWS.Messaggio() = PWS.Messaggio.GetMessaggi(letti)
-            For Each pwsMessaggio As PWS.Messaggio In ones
+            Dim messaggi As PWS.Messaggio() = PWS.Messaggio.GetMessaggi(letti)
+            For Each pwsMessaggio As PWS.Messaggio In messaggi
                 numOperazioni += 1
                 pwsMessaggio.ID = numOperazioni
-                server.Log("RenrevoDevice.ac |" & vbCrLf & " (op." & numOperazioni & ") [" & ID & "-" & CType(connection.Client.LocalEndPoint, Net.IPEndPoint).Port & "-" & CType(connection.Client.RemoteEndPoint, Net.IPEndPoint).Port & "] Ricevuto: " & pwsMessaggio.ToString, TraceEventType.Information, 0)
+                server.Log("RenrevoDevice.LetturaCompletata |" & vbCrLf & " (op." & numOperazioni & ") [" & ID & "-" & CType(connection.Client.LocalEndPoint, Net.IPEndPoint).Port & "-" & CType(connection.Client.RemoteEndPoint, Net.IPEndPoint).Port & "] Ricevuto: " & pwsMessaggio.ToString, TraceEventType.Information, 0)
                 pwsMessaggio.stato = PWS.Messaggio.StatoMessaggio.InElaborazione
                 Dim t1 As New Threading.Thread(Sub() Me.ElaboraEInviaComando(pwsMessaggio))
                 t1.Name = Me.description & "@" & Me.ID & " - op." & pwsMessaggio.ID
@@ -74,7 +73,7 @@ Public Class RenrevoDevice
                 t1.Start()
             Next
         Catch ex As Exception
-            server.Log("RenrevoDevice.ac |" & ex.Message, TraceEventType.Warning, 0)
+            server.Log("RenrevoDevice.LetturaCompletata |" & ex.Message, TraceEventType.Warning, 0)
         End Try
         If Me.newconn Then
             'funzione disabilitata con questo if
@@ -101,7 +100,7 @@ Public Class RenrevoDevice
             (old_m.stato = PWS.Messaggio.StatoMessaggio.Elaborato OrElse old_m.stato = PWS.Messaggio.StatoMessaggio.NonInviato) Then
             SyncLock old_m
                 m.tempo_fine = Date.Now.ToFileTimeUtc
-                m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
+                m.tempo = (m.tempo_fine - m.tempo_inizio) / 10000
                 old_m.tempo = m.tempo
                 If Me.InviaComandoPWS(old_m) = 0 Then
                     m.stato = PWS.Messaggio.StatoMessaggio.Salvato
@@ -116,22 +115,22 @@ Public Class RenrevoDevice
             SyncLock old_m
                 If old_m.command.Contains("Accesso Valido") Then
                     m.tempo_fine = Date.Now.ToFileTimeUtc
-                    m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
+                    m.tempo = (m.tempo_fine - m.tempo_inizio) / 10000
                     old_m.tempo = m.tempo
                     Dim dataScarto = Date.FromFileTimeUtc(old_m.tempo_fine).ToLocalTime
-                    old_m.command = old_m.source & "#" & old_m.barcode & Chr(27) & "E^ Accesso Negato" & Chr(27) & "E" & _
+                    old_m.command = old_m.source & "#" & old_m.barcode & PWS.Messaggio.ESC & "E^ Accesso Negato" & PWS.Messaggio.ESC & "E" & _
                         "TU " & dataScarto.Day & "/" & dataScarto.Month & "/" & dataScarto.Year & " " & dataScarto.Hour & ":" & dataScarto.Minute & ":" & dataScarto.Second & _
-                        IIf(server.sound, Chr(27) & "[4q", "") & Chr(27) & "[7q" & Chr(27) & "[8q" & Chr(13)
+                        IIf(server.sound, PWS.Messaggio.ESC & "[4q", "") & PWS.Messaggio.ESC & "[7q" & PWS.Messaggio.ESC & "[8q" & vbCr
                     InviaComandoPWS(old_m)
                 Else
                     'modifica messaggio arrivato in ritardo, inserendo "rilevato In Tempo" se non presente
                     m.tempo_fine = Date.Now.ToFileTimeUtc
-                    m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
+                    m.tempo = (m.tempo_fine - m.tempo_inizio) / 10000
                     old_m.tempo = m.tempo
-                    If Not old_m.command.Contains(Chr(27) & "E^") AndAlso old_m.command.Contains(Chr(27) & "E* ") Then
-                        old_m.command = old_m.command.Insert(old_m.command.IndexOf(Chr(27) & "E") + 2, "^")
-                    ElseIf Not old_m.command.Contains(Chr(27) & "E^") Then
-                        old_m.command = old_m.command.Insert(old_m.command.IndexOf(Chr(27) & "E") + 2, "^ ")
+                    If Not old_m.command.Contains(PWS.Messaggio.ESC & "E^") AndAlso old_m.command.Contains(PWS.Messaggio.ESC & "E* ") Then
+                        old_m.command = old_m.command.Insert(old_m.command.IndexOf(PWS.Messaggio.ESC & "E") + 2, "^")
+                    ElseIf Not old_m.command.Contains(PWS.Messaggio.ESC & "E^") Then
+                        old_m.command = old_m.command.Insert(old_m.command.IndexOf(PWS.Messaggio.ESC & "E") + 2, "^ ")
                     End If
                     InviaComandoPWS(old_m)
                 End If
@@ -142,9 +141,9 @@ Public Class RenrevoDevice
                                                 (old_m.stato = PWS.Messaggio.StatoMessaggio.Timeout AndAlso old_m.source <> m.source)) Then
             'avviso che la base è ancora in elaborazione in tempo apertura a impulso70 sec > can2(65 sec) + timeout(5sec)
             'modifica  messaggio con stato "ElaboratoInTempo"
-            m.command = m.source & "#" & m.barcode & Chr(27) & "E** In elaborazione" & IIf(server.sound, Chr(27) & "[4q", "") & Chr(27) & "[7q" & Chr(27) & "[8q" & Chr(13)
+            m.command = m.source & "#" & m.barcode & PWS.Messaggio.ESC & "E** In elaborazione" & IIf(server.sound, PWS.Messaggio.ESC & "[4q", "") & PWS.Messaggio.ESC & "[7q" & PWS.Messaggio.ESC & "[8q" & vbCr
             m.tempo_fine = Date.Now.ToFileTimeUtc
-            m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
+            m.tempo = (m.tempo_fine - m.tempo_inizio) / 10000
             InviaComandoPWS(m)
 
         ElseIf old_m Is Nothing OrElse old_m.stato <> PWS.Messaggio.StatoMessaggio.Timeout Then
@@ -163,9 +162,9 @@ Public Class RenrevoDevice
                 SyncLock m
                     If Not mexConScarto Is Nothing Then
                         m.stato = PWS.Messaggio.StatoMessaggio.Elaborato
-                        m.command = mexConScarto.Insert(mexConScarto.IndexOf(Chr(27) & "E") + 2, "* ")
+                        m.command = mexConScarto.Insert(mexConScarto.IndexOf(PWS.Messaggio.ESC & "E") + 2, "* ")
                         m.tempo_fine = Date.Now.ToFileTimeUtc
-                        m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
+                        m.tempo = (m.tempo_fine - m.tempo_inizio) / 10000
                     Else
                         SyncLock server.MessaggiInElaborazione
                             server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
@@ -177,13 +176,13 @@ Public Class RenrevoDevice
                 SyncLock m
                     If Not mexConScarto Is Nothing Then
                         m.tempo_fine = Date.Now.ToFileTimeUtc
-                        m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
+                        m.tempo = (m.tempo_fine - m.tempo_inizio) / 10000
                         If InviaComandoPWS(m) = 0 Then
                             m.stato = PWS.Messaggio.StatoMessaggio.Salvato
                         Else
                             m.stato = PWS.Messaggio.StatoMessaggio.NonInviato
                         End If
-                        If Not (m.command.Contains("Accesso Valido") OrElse (m.command.Contains("Accesso Negato") And m.command.Contains(Chr(27) & "ETU"))) Then
+                        If Not (m.command.Contains("Accesso Valido") OrElse (m.command.Contains("Accesso Negato") And m.command.Contains(PWS.Messaggio.ESC & "ETU"))) Then
                             SyncLock server.MessaggiInElaborazione
                                 server.MessaggiInElaborazione.Remove(m.barcode & "-" & m.source)
                             End SyncLock
@@ -207,8 +206,8 @@ Public Class RenrevoDevice
                 If m.stato = PWS.Messaggio.StatoMessaggio.InElaborazione Then
                     m.stato = PWS.Messaggio.StatoMessaggio.Timeout
                     m.tempo_fine = Date.Now.ToFileTimeUtc
-                    m.tempo = (m.tempo_fine - m.tempo_inzio) / 10000
-                    m.command = m.source & "#" & m.barcode & Chr(27) & "ETimeout - Riprovare" & IIf(server.sound, Chr(27) & "[4q", "") & Chr(27) & "[7q" & Chr(27) & "[8q" & Chr(13)
+                    m.tempo = (m.tempo_fine - m.tempo_inizio) / 10000
+                    m.command = m.source & "#" & m.barcode & PWS.Messaggio.ESC & "ETimeout - Riprovare" & IIf(server.sound, PWS.Messaggio.ESC & "[4q", "") & PWS.Messaggio.ESC & "[7q" & PWS.Messaggio.ESC & "[8q" & vbCr
                     InviaComandoPWS(m)
                     server.Log("RenrevoDevice.timeoutThread |" & vbCrLf & "TIMEOUT! [" & Me.ID & "-" & CType(connection.Client.LocalEndPoint, Net.IPEndPoint).Port & "-" & CType(connection.Client.RemoteEndPoint, Net.IPEndPoint).Port & "] " & Threading.Thread.CurrentThread.Name & ": " & m.tempo, TraceEventType.Warning, 0)
                 End If
@@ -258,13 +257,11 @@ Public Class RenrevoDevice
                         If rebootBase Then
                             Using client As Net.WebClient = New Net.WebClient
                                 Dim values As New Collections.Specialized.NameValueCollection
-                                Dim StreamValue As String
                                 Dim URI As String = "http://" & dev.ip.ToString & "/Forms/reboot_1"
 
                                 values.Add("Submit", "Reboot")
 
-                                Dim responseArray() As Byte = client.UploadValues(URI, "POST", values)
-                                StreamValue = New System.Text.UTF8Encoding().GetString(responseArray)
+                                client.UploadValues(URI, "POST", values)
                                 rebootBase = False
                             End Using
                             System.Threading.Thread.Sleep(15000)
@@ -467,7 +464,7 @@ Public Class RenrevoDevice
     ''' </summary>
     ''' <returns>0 se l'invio e' andato bene, un valore positivo altrimenti</returns>
     Public Function Apri() As Integer
-        Return EseguiTransazione(Asc("V"), 2, "%17" & "-" & "5")
+        Return EseguiTransazione(Asc("V"), 2, "%17-5")
     End Function
 
     ''' <summary>
@@ -483,7 +480,7 @@ Public Class RenrevoDevice
     ''' </summary>
     ''' <returns>0 se l'invio e' andato bene, un valore positivo altrimenti</returns>
     Public Function Azzera() As Integer
-        Dim rc As Integer = EseguiTransazione(Asc("v"), 1, "%" & "6" & "8")
+        Dim rc As Integer = EseguiTransazione(Asc("v"), 1, "%68")
         If rc = 0 Then
             Entrati = 0
             Usciti = 0
@@ -547,16 +544,16 @@ Public Class RenrevoDevice
                 If ris(0) = 1 Then
                     comandoPWS = _
                     mex_IN.source & "#" & _
-                    IIf(ris(1).ToString = "PASSEPARTOUT", "", mex_IN.barcode & Chr(27) & "E") & "Accesso Valido" & Chr(27) & "E" & ris(1).ToString & _
-                    IIf(server.sound, Chr(27) & "[1q" & Chr(27) & "[0q" & Chr(27) & "[0q", "") & Chr(27) & "[6q" & Chr(13)
+                    IIf(ris(1).ToString = "PASSEPARTOUT", "", mex_IN.barcode & PWS.Messaggio.ESC & "E") & "Accesso Valido" & PWS.Messaggio.ESC & "E" & ris(1).ToString & _
+                    IIf(server.sound, PWS.Messaggio.ESC & "[1q" & PWS.Messaggio.ESC & "[0q" & PWS.Messaggio.ESC & "[0q", "") & PWS.Messaggio.ESC & "[6q" & vbCr
                 ElseIf ris(0) = 9 Then
                     comandoPWS = _
-                    mex_IN.source & "#" & mex_IN.barcode & Chr(27) & "E" & ris(1).ToString & _
-                    IIf(server.sound, Chr(27) & "[1q" & Chr(27) & "[0q" & Chr(27) & "[0q", "") & Chr(27) & "[6q" & Chr(13)
+                    mex_IN.source & "#" & mex_IN.barcode & PWS.Messaggio.ESC & "E" & ris(1).ToString & _
+                    IIf(server.sound, PWS.Messaggio.ESC & "[1q" & PWS.Messaggio.ESC & "[0q" & PWS.Messaggio.ESC & "[0q", "") & PWS.Messaggio.ESC & "[6q" & vbCr
                 Else
                     comandoPWS = _
-                    mex_IN.source & "#" & mex_IN.barcode & Chr(27) & "EAccesso Negato" & Chr(27) & "E" & ris(1).ToString & _
-                    IIf(server.sound, Chr(27) & "[4q", "") & Chr(27) & "[7q" & Chr(27) & "[8q" & Chr(13)
+                    mex_IN.source & "#" & mex_IN.barcode & PWS.Messaggio.ESC & "EAccesso Negato" & PWS.Messaggio.ESC & "E" & ris(1).ToString & _
+                    IIf(server.sound, PWS.Messaggio.ESC & "[4q", "") & PWS.Messaggio.ESC & "[7q" & PWS.Messaggio.ESC & "[8q" & vbCr
                 End If
 
             End If

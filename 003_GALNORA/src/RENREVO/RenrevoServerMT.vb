@@ -55,7 +55,7 @@ Partial Public Class RenrevoServerMT
     Public Sub Log(ByVal testo As String, ByVal type As TraceEventType, Optional ByVal eventID As Integer = 0)
         logger.WriteEntry(testo, type, eventID)
     End Sub
-    Public Function GetDeviceIPByName(ByVal name As String) As RenrevoDevice
+    Public Function GetDeviceByName(ByVal name As String) As RenrevoDevice
         For Each c As Contenitore In Me.Contenitori
             For Each d As KeyValuePair(Of Integer, RenrevoDevice) In c.Dispositivi
                 If d.Value.description = name Then
@@ -276,7 +276,7 @@ Partial Public Class RenrevoServerMT
                     If params.Length > 1 Then
                         If IsNumeric(params(1)) Then
                             Dim giorni As Integer = params(1)
-                            result = "RISPOSTA;" & CDate(t.AddDays(giorni)).ToString
+                            result = "RISPOSTA;" & t.AddDays(giorni).ToString
                         Else
                             result = "ERRORE|parametro non valido"
                         End If
@@ -360,7 +360,7 @@ Partial Public Class RenrevoServerMT
 
     Function elaborazioneComandoController(ByVal dati As String()) As String()
         Dim result As String() = {}
-        Dim ll As Object() = {}
+        Dim esito As Object() = {}
         Select Case dati(0)
 
             Case "STATO"
@@ -369,20 +369,20 @@ Partial Public Class RenrevoServerMT
                 Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Stato connessioni server: " & result(0), TraceEventType.Information)
             Case "WS"
                 If dati(1) = "0" Then
-                    ll = serverMT.controlla(dati(2), 0, dati(3), 0, False)
+                    esito = serverMT.controlla(dati(2), 0, dati(3), 0, False)
                 Else
-                    ll = serverMT.controlla(dati(2), 0, dati(3), 0, True)
+                    esito = serverMT.controlla(dati(2), 0, dati(3), 0, True)
                 End If
-                For n As Integer = 0 To ll.Length - 1
+                For n As Integer = 0 To esito.Length - 1
                     ReDim Preserve result(n)
-                    result(n) = ll(n)
+                    result(n) = esito(n)
                 Next
             Case "RENREVO"
                 ReDim result(0)
                 Select Case dati(1)
                     Case "0"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.Check()
                             If e = 0 Then
                                 result(0) = "Dispositivi pronto"
@@ -396,7 +396,7 @@ Partial Public Class RenrevoServerMT
                         Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Check " & dati(2) & ": " & result(0), TraceEventType.Information)
                     Case "1"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.EseguiTransazione(&HFF, 0, 0)
                             If e = 0 Then
                                 result(0) = "Reset dispositivo effettuato"
@@ -410,7 +410,7 @@ Partial Public Class RenrevoServerMT
                         Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Reset " & dati(2) & ": " & result(0), TraceEventType.Information)
                     Case "2"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.Apri()
                             If e = 0 Then
                                 result(0) = "Apertura forzata"
@@ -424,7 +424,7 @@ Partial Public Class RenrevoServerMT
                         Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Open " & dati(2) & ": " & result(0), TraceEventType.Information)
                     Case "3"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.EseguiTransazione(&HFF, 0, 0)
                             If e = 0 Then
                                 result(0) = "Sbarra sbloccata"
@@ -438,7 +438,7 @@ Partial Public Class RenrevoServerMT
                         Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Unblock " & dati(2) & ": " & result(0), TraceEventType.Information)
                     Case "4"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.EseguiTransazione(&H4B, 0, 0)
                             If e = 0 Then
                                 result(0) = "Acknowledge inviato"
@@ -452,7 +452,7 @@ Partial Public Class RenrevoServerMT
                         Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Acknowledge " & dati(2) & ": " & result(0), TraceEventType.Information)
                     Case "5"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.EseguiTransazione(&H56, 2, "%17-0")
                             If e = 0 Then
                                 result(0) = "Test effettuato con successo"
@@ -466,7 +466,7 @@ Partial Public Class RenrevoServerMT
                         Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Test Accesso OK " & dati(2) & ": " & result(0), TraceEventType.Information)
                     Case "6"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.EseguiTransazione(&H56, 2, "%32-6")
                             If e = 0 Then
                                 result(0) = "Test effettuato con successo"
@@ -485,7 +485,7 @@ Partial Public Class RenrevoServerMT
                 Select Case dati(1)
                     Case "0"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Dim e As Integer = d.Check()
                             If e = 0 Then
                                 result(0) = "Dispositivo pronto"
@@ -499,14 +499,12 @@ Partial Public Class RenrevoServerMT
                         Log("RenrevoServerMT.elaborazioneComandoController |" & vbCrLf & " Check " & dati(2) & ": " & result(0), TraceEventType.Information)
                     Case "1"
                         Try
-                            Dim d As RenrevoDevice = GetDeviceIPByName(dati(2))
-                            Dim banana As Byte()
+                            Dim d As RenrevoDevice = GetDeviceByName(dati(2))
                             Using client As New System.Net.WebClient()
                                 Dim reqparm As New System.Collections.Specialized.NameValueCollection()
                                 Dim url As String = "http://" & d.ip.ToString & "/Forms/reboot_1"
                                 reqparm.Add("Submit", "Reboot")
-                                banana = client.UploadValues(url, "POST", reqparm)
-                                Dim responsebody As String = New UTF8Encoding().GetString(banana)
+                                client.UploadValues(url, "POST", reqparm)
                             End Using
                             result(0) = "Il dispositivo si sta riavviando"
                         Catch ex As Exception
