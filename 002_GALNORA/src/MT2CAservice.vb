@@ -76,7 +76,7 @@ Public Class MT2CAservice
             If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.AccettaTCP Then
                 server.serverRENREVO.PausaAccetta()
             End If
-            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.accettaUDP Then
+            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.AccettaUDP Then
                 server.serverRENREVO.PausaAccettaUDP()
             End If
             MyBase.OnPause()
@@ -100,7 +100,7 @@ Public Class MT2CAservice
             If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.AccettaTCP Then
                 server.serverRENREVO.AccettaConnessioni()
             End If
-            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.accettaUDP Then
+            If beforePause = RENREVO.StatoServer.Accetta OrElse beforePause = RENREVO.StatoServer.AccettaUDP Then
                 server.serverRENREVO.AccettaUDP()
             End If
             MyBase.OnContinue()
@@ -142,7 +142,7 @@ Public Class MT2CAservice
             End If
 
         Catch ex As Exception
-            server.Log("MT2CAservice.keepAvakeTimer_Elapsed |" & ControlChars.NewLine _
+            server.Log("MT2CAservice.keepAwakeTimer_Elapsed |" & ControlChars.NewLine _
                        & " Errore! Impossibile mantenere la connessione col server attiva!" & ControlChars.NewLine _
                        & ex.Message, TraceEventType.Error)
         End Try
@@ -180,9 +180,9 @@ Public Class MT2CAservice
     End Sub
 
     Sub Avvia()
-        ' Devices are connected only from state 0, right after accepting starts. The match on
+        ' Devices are connected only from state Fermo, right after accepting starts. The match on
         ' "Base" is a case-sensitive prefix match.
-        If server.serverRENREVO.stato = 0 Then
+        If server.serverRENREVO.stato = RENREVO.StatoServer.Fermo Then
             server.serverRENREVO.AccettaConnessioni()
             For Each cont In server.serverRENREVO.Contenitori
                 For Each dev In cont.Dispositivi
@@ -236,7 +236,7 @@ Class MT2CAserver
         ' The keys are numbered from 1, so a count of 2 reads CodiceContenitore1 and
         ' CodiceContenitore2. A missing count gives 0 and the loop adds nothing.
         For i = 0 To ConfigurationManager.AppSettings.Item("NumeroContenitori") - 1
-            serverRENREVO.AggiungiContenitore(CInt(i + 1), ConfigurationManager.AppSettings.Item("CodiceContenitore" & (i + 1)), ConfigurationManager.AppSettings.Item("DSCRcontenitore" & (i + 1)), ConfigurationManager.AppSettings.Item("SogliaContenitore" & (i + 1)))
+            serverRENREVO.AggiungiContenitore(i + 1, ConfigurationManager.AppSettings.Item("CodiceContenitore" & (i + 1)), ConfigurationManager.AppSettings.Item("DSCRcontenitore" & (i + 1)), ConfigurationManager.AppSettings.Item("SogliaContenitore" & (i + 1)))
         Next
         ' Containers are added before devices, and each device's last argument is a container
         ' code.
@@ -280,7 +280,7 @@ Class MT2CAserver
         ' 151 switch UDP, and 160 and 161 connect or disconnect the Base devices.
         Select Case command
             Case 130 'avvia
-                If serverRENREVO.stato = 0 Then
+                If serverRENREVO.stato = RENREVO.StatoServer.Fermo Then
                     serverRENREVO.AccettaConnessioni()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Server avviato", TraceEventType.Information)
@@ -295,7 +295,7 @@ Class MT2CAserver
             Case 140
                 ' Accepting is reopened only when the server is running and TCP is not already
                 ' being accepted.
-                If serverRENREVO.stato <> RENREVO.StatoServer.Accetta AndAlso serverRENREVO.stato <> RENREVO.StatoServer.AccettaTCP AndAlso serverRENREVO.stato <> 0 Then
+                If serverRENREVO.stato <> RENREVO.StatoServer.Accetta AndAlso serverRENREVO.stato <> RENREVO.StatoServer.AccettaTCP AndAlso serverRENREVO.stato <> RENREVO.StatoServer.Fermo Then
                     serverRENREVO.AccettaConnessioni()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Ricezione delle connessioni TCP abilitata", TraceEventType.Information)
@@ -308,14 +308,14 @@ Class MT2CAserver
                 End If
 
             Case 150
-                If serverRENREVO.stato <> RENREVO.StatoServer.Accetta AndAlso serverRENREVO.stato <> RENREVO.StatoServer.accettaUDP AndAlso serverRENREVO.stato <> 0 Then
+                If serverRENREVO.stato <> RENREVO.StatoServer.Accetta AndAlso serverRENREVO.stato <> RENREVO.StatoServer.AccettaUDP AndAlso serverRENREVO.stato <> RENREVO.StatoServer.Fermo Then
                     serverRENREVO.AccettaUDP()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Ricezione delle connessioni UDP abilitata", TraceEventType.Information)
                 End If
 
             Case 151
-                If serverRENREVO.stato = RENREVO.StatoServer.Accetta OrElse serverRENREVO.stato = RENREVO.StatoServer.accettaUDP Then
+                If serverRENREVO.stato = RENREVO.StatoServer.Accetta OrElse serverRENREVO.stato = RENREVO.StatoServer.AccettaUDP Then
                     serverRENREVO.PausaAccettaUDP()
                     Log("MT2CAserver.CustomCommand |" & ControlChars.NewLine _
                         & " Ricezione delle connessioni UDP disabilitata", TraceEventType.Information)
@@ -361,7 +361,6 @@ Class MT2CAserver
         Dim bytes As Byte()
         Dim bytesRead As Integer
         Dim dataReceived As String
-        Dim IPadd As String
         EventLog.WriteEntry("MT2CAservice", "AscoltoTCP")
         ' This accepts a single client on port 10025, answers it once, and then returns.
         Dim listener As New TcpListener(IPAddress.Any, 10025)
@@ -371,14 +370,13 @@ Class MT2CAserver
 
             Dim client As TcpClient = listener.AcceptTcpClient
             EventLog.WriteEntry("MT2CAservice", "CustCmd : " & CType(client.Client.RemoteEndPoint, IPEndPoint).Address.ToString)
-            IPadd = CType(client.Client.RemoteEndPoint, IPEndPoint).Address.ToString
 
             netStream = client.GetStream
 
             ' ReDim with an upper bound of n allocates n+1 bytes, and Read fills at most n of
             ' them. A single Read can return only part of what the client sent.
             ReDim bytes(client.ReceiveBufferSize)
-            bytesRead = netStream.Read(bytes, 0, CInt(client.ReceiveBufferSize))
+            bytesRead = netStream.Read(bytes, 0, client.ReceiveBufferSize)
             ' ISO-8859-1 maps each byte to exactly one character, so the reply echoes the bytes
             ' that were read.
             dataReceived = Encoding.GetEncoding("iso-8859-1").GetString(bytes, 0, bytesRead)
