@@ -12,7 +12,7 @@ Public Class fMain
     Private lockConnessione As New Object
     Private errore As Boolean
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub fMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         errore = False
         connesso = False
@@ -38,7 +38,7 @@ Public Class fMain
 
     End Sub
 
-    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub fMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         If MessageBox.Show("Sei sicuro?", "Chiusura", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then
             e.Cancel = True
@@ -59,7 +59,7 @@ Public Class fMain
     ''' Fires every 1000 ms and is started only for administrators. It refreshes the status through
     ''' the btnStatus handler.
     ''' </summary>
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles fMainTimer.Tick
+    Private Sub fMainTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles fMainTimer.Tick
 
         btnStatus.PerformClick()
 
@@ -86,7 +86,6 @@ Public Class fMain
             Dim del As New ChangeButtonTextDelegate(AddressOf ChangeButtonText)
             Me.Invoke(del, New Object() {ctrl, text})
         Else
-            ctrl = DirectCast(ctrl, Button)
             ctrl.Text = text
         End If
     End Sub
@@ -97,7 +96,6 @@ Public Class fMain
             Dim del As New ChangeTextBoxTextDelegate(AddressOf ChangeTextBoxText)
             Me.Invoke(del, New Object() {ctrl, text})
         Else
-            ctrl = DirectCast(ctrl, TextBox)
             ctrl.Text = text
         End If
     End Sub
@@ -596,7 +594,7 @@ Public Class fMain
                     ' Visual Basic array bounds are inclusive, so this holds ReceiveBufferSize + 1
                     ' bytes, while Read is given ReceiveBufferSize.
                     Dim Reader(tcpClient.ReceiveBufferSize) As Byte
-                    Dim bytesRead As Integer = networkStream.Read(Reader, 0, CInt(tcpClient.ReceiveBufferSize))
+                    Dim bytesRead As Integer = networkStream.Read(Reader, 0, tcpClient.ReceiveBufferSize)
                     Return System.Text.Encoding.GetEncoding("iso-8859-1").GetString(Reader, 0, bytesRead)
                 Else
                     Return ""
@@ -773,7 +771,6 @@ Public Class fMain
     Protected Sub comandoPWSThread(ByVal val As Integer, ByVal dev As String)
 
         Dim result As String = ""
-        Dim par As String = ""
 
         Try
             If dev Is Nothing Then
